@@ -520,6 +520,26 @@ Module CalculateProductMaterialPayTypeForExport
         Return True
     End Function
     ''' <summary>
+    ''' One ProductPrice row. A null ID, price or date makes the method return False.
+    ''' </summary>
+    Private Function SetProductPriceDataForExport(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal rPriceData As DataRow, ByVal forCenterDB As Boolean, ByRef rsData As Export_ProductPrice_Data, ByRef resultText As String) As Boolean
+        rsData = New Export_ProductPrice_Data
+        Try
+            rsData.ProductPriceID = CInt(rPriceData("ProductPriceID"))
+            rsData.ProductID = CInt(rPriceData("ProductID"))
+            rsData.SaleMode = CInt(rPriceData("SaleMode"))
+            rsData.ProductPrice = CDec(rPriceData("ProductPrice"))
+            rsData.FromDate = CDate(rPriceData("FromDate"))
+            rsData.ToDate = CDate(rPriceData("ToDate"))
+        Catch ex As Exception
+            resultText = ex.ToString
+            Return False
+        End Try
+
+        resultText = ""
+        Return True
+    End Function
+    ''' <summary>
     ''' Same rules as SetProductDataForExport: null text becomes "" on the source row, and a null ID
     ''' or flag makes the method return False.
     ''' </summary>
