@@ -46,3 +46,10 @@ CREATE TABLE Export_Sale_OrderPromotionDiscountDetail (TransactionID INT NOT NUL
 CREATE TABLE Export_Sale_OrderPromotionDiscountLinkDetail LIKE Export_Sale_OrderPromotionDiscountDetail;
 CREATE TABLE Export_Sale_PaymentDetail (TransactionID INT NOT NULL, ComputerID INT NOT NULL, PayDetailID INT NOT NULL, PayTypeID INT, PayPrice DECIMAL(18,4), PayPriceBeforeVAT DECIMAL(18,4), PayPriceVAT DECIMAL(18,4), CreditCardType INT, CreditCardNo VARCHAR(50), PaymentNote VARCHAR(200), SaleDate DATE, ShopID INT);
 CREATE TABLE Export_Sale_PaymentByOrderDetail (TransactionID INT NOT NULL, ComputerID INT NOT NULL, OrderDetailID INT NOT NULL, PayDetailID INT NOT NULL, ProductID INT, ProductName VARCHAR(100), ProductSetType INT, PayTypeID INT, PayPrice DECIMAL(18,4), PayPriceBeforeVAT DECIMAL(18,4), PayPriceVAT DECIMAL(18,4), CreditCardType INT, CreditCardNo VARCHAR(50), PaymentNote VARCHAR(200), SaleDate DATE, ShopID INT);
+CREATE TABLE MemberGroup (MemberGroupID INT PRIMARY KEY, MemberGroupCode VARCHAR(50), MemberGroupName VARCHAR(100));
+CREATE TABLE Members (MemberID INT PRIMARY KEY, MemberCode VARCHAR(50), MemberFirstName VARCHAR(100), MemberLastName VARCHAR(100), MemberGroupID INT NOT NULL DEFAULT 0);
+CREATE TABLE PromotionPriceGroup (PriceGroupID INT PRIMARY KEY, PromotionPriceName VARCHAR(100));
+CREATE TABLE CreditCardType (CCTypeID INT PRIMARY KEY, CreditCardType VARCHAR(50));
+CREATE TABLE BankName (BankNameID INT PRIMARY KEY, BankName VARCHAR(100));
+CREATE TABLE SessionEndDayDetail (ProductLevelID INT NOT NULL, SessionDate DATE NOT NULL, IsEndDay TINYINT NOT NULL DEFAULT 0);
+CREATE TABLE Export_Sale_AutoExportToCenterDBLog (ProductLevelID INT NOT NULL, SaleDate DATE NOT NULL, ExportDateTime DATETIME);
