@@ -268,15 +268,15 @@ Public Class POSCalculateDataForExport
         Return CalculateSaleForExport.CalculateUseCouponvoucherForExportProcess(dbUtil, objCnn, objCenterCnn, dt, False, True, writeLogFolder, resultText)
     End Function
     ''' <summary>
-    ''' Uses the same single-transaction fetch as the sale export, so the coupon process receives
-    ''' the whole transaction's rows.
+    ''' Fetches the voucher payments of the one transaction, so the coupon process receives the same
+    ''' columns as from the all-day fetch.
     ''' </summary>
     Public Shared Function CalculateUseCouponVoucherForExportForOneTransaction_ForCenterDB(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objCenterCnn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal isFrontTable As Boolean, ByVal writeLogFolder As String, ByRef resultText As String) As Boolean
         Dim logText As String
         logText = "Export Use Copon/ Voucher For One Transaction For CenterDB : TransactionID = " & transID & ", ComputerID = " & transComID
         UtilModule.WriteDataLogFile(writeLogFolder, logText, "")
         Dim dt As DataTable
-        dt = CalculateDataSQL.GetTransactionForCalculateData(dbUtil, objCnn, transID, transComID, isFrontTable, True)
+        dt = CalculateDataSQL.GetPayByVoucherForCalculateData(dbUtil, objCnn, transID, transComID, isFrontTable)
         Return CalculateSaleForExport.CalculateUseCouponvoucherForExportProcess(dbUtil, objCnn, objCenterCnn, dt, isFrontTable, True, writeLogFolder, resultText)
     End Function
     ''' <summary>
