@@ -10,7 +10,7 @@ Public Class CenterSaleExportTests
         Exec(shop, "INSERT INTO PromotionPriceGroup VALUES (3, 'Soup deal')")
         Exec(shop, "INSERT INTO CreditCardType VALUES (1, 'VISA')")
         Exec(shop, "INSERT INTO MemberGroup VALUES (1, 'MG1', 'Gold')")
-        Exec(shop, "INSERT INTO Members VALUES (9, 'M9', 'Ann', 'Lee', 1)")
+        Exec(shop, "INSERT INTO Members(MemberID, MemberCode, MemberFirstName, MemberLastName, MemberGroupID) VALUES (9, 'M9', 'Ann', 'Lee', 1)")
         Exec(shop, "UPDATE OrderTransaction SET MemberDiscountID = 9 WHERE TransactionID = 1")
     End Sub
 
