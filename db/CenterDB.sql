@@ -38,3 +38,10 @@ CREATE TABLE Member_RedeemOrderTransaction (TransactionID INT NOT NULL, Computer
     MemberID INT, MemberCode VARCHAR(50), MemberGroupCode VARCHAR(50), MemberGroupName VARCHAR(100), MemberFirstName VARCHAR(100), MemberLastName VARCHAR(100), UpdateDate DATETIME);
 CREATE TABLE Member_RedeemOrderDetail (TransactionID INT NOT NULL, ComputerID INT NOT NULL, OrderDetailID INT NOT NULL, RedeemID INT, RedeemName VARCHAR(100), ProductID INT, ProductCode VARCHAR(50), ProductName VARCHAR(100), Amount DECIMAL(18,4), RedeemType INT, VoucherTypeID INT, VoucherTypeName VARCHAR(100), VoucherNumber VARCHAR(50),
     PointPerUnit DECIMAL(18,4), PointPerPaymentAmount DECIMAL(18,4), TotalPoint DECIMAL(18,4), PaymentAmount DECIMAL(18,4), UpdateDate DATETIME);
+CREATE TABLE MasterData_Product (ProductID INT NOT NULL, ProductCode VARCHAR(50), ProductName VARCHAR(100), ProductDeptID INT, ProductDeptCode VARCHAR(50), ProductDeptName VARCHAR(100), ProductGroupID INT, ProductGroupCode VARCHAR(50), ProductGroupName VARCHAR(100),
+    ProductSetType INT, VATType INT, HasServiceCharge TINYINT, Activated TINYINT, Deleted TINYINT, UpdateDate DATETIME, SyncDateTime DATETIME);
+CREATE TABLE MasterData_ProductPrice (ProductPriceID INT NOT NULL, ProductID INT NOT NULL, ProductPrice DECIMAL(18,4), SaleMode INT, FromDate DATE, ToDate DATE);
+CREATE TABLE MasterData_SaleMode (SaleMode INT NOT NULL, SaleModeName VARCHAR(100));
+CREATE TABLE MasterData_Material (MaterialID INT NOT NULL, MaterialCode VARCHAR(50), MaterialName VARCHAR(100), MaterialDeptID INT, MaterialDeptCode VARCHAR(50), MaterialDeptName VARCHAR(100), MaterialGroupID INT, MaterialGroupCode VARCHAR(50), MaterialGroupName VARCHAR(100),
+    TaxType INT, UnitSmallID INT, Deleted TINYINT, UpdateDate DATETIME, SyncDateTime DATETIME);
+CREATE TABLE MasterData_MaterialUnit (UnitSmallID INT NOT NULL, UnitID INT NOT NULL, UnitSmallName VARCHAR(50), UnitLargeName VARCHAR(50), UnitSmallRatio INT, UnitLargeRatio INT);
