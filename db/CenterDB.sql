@@ -45,3 +45,26 @@ CREATE TABLE MasterData_SaleMode (SaleMode INT NOT NULL, SaleModeName VARCHAR(10
 CREATE TABLE MasterData_Material (MaterialID INT NOT NULL, MaterialCode VARCHAR(50), MaterialName VARCHAR(100), MaterialDeptID INT, MaterialDeptCode VARCHAR(50), MaterialDeptName VARCHAR(100), MaterialGroupID INT, MaterialGroupCode VARCHAR(50), MaterialGroupName VARCHAR(100),
     TaxType INT, UnitSmallID INT, Deleted TINYINT, UpdateDate DATETIME, SyncDateTime DATETIME);
 CREATE TABLE MasterData_MaterialUnit (UnitSmallID INT NOT NULL, UnitID INT NOT NULL, UnitSmallName VARCHAR(50), UnitLargeName VARCHAR(50), UnitSmallRatio INT, UnitLargeRatio INT);
+CREATE TABLE DB_ShopInfo (ShopID INT NOT NULL, ShopName VARCHAR(100), RegionID INT, Ordering INT, Activate TINYINT);
+CREATE TABLE DB_ProductGroup (ProductGroupID INT NOT NULL, ShopID INT NOT NULL, ProductGroupCode VARCHAR(50), ProductGroupName VARCHAR(100), Ordering INT);
+CREATE TABLE DB_ProductDept (ProductDeptID INT NOT NULL, ShopID INT NOT NULL, ProductDeptCode VARCHAR(50), ProductDeptName VARCHAR(100), ProductGroupID INT, Ordering INT);
+CREATE TABLE DB_ProductItem (ProductItemID INT NOT NULL, ShopID INT NOT NULL, ProductItemCode VARCHAR(50), ProductItemName VARCHAR(100), ProductDeptID INT, Ordering INT);
+CREATE TABLE DB_PayTypeInfo (PayTypeID INT NOT NULL, ShopID INT NOT NULL, PayTypeCode VARCHAR(50), PayTypeName VARCHAR(100), EDCType INT, Ordering INT);
+CREATE TABLE DB_PromotionInfo (PromotionID INT NOT NULL, ShopID INT NOT NULL, PromotionCode VARCHAR(50), PromotionName VARCHAR(100), Ordering INT);
+CREATE TABLE DB_VoucherInfo (VoucherTypeID INT NOT NULL, ShopID INT NOT NULL, VoucherTypeCode VARCHAR(50), VoucherTypeName VARCHAR(100), Ordering INT);
+CREATE TABLE DB_SumSaleByDate (ShopID INT NOT NULL, SaleDate DATE NOT NULL, TotalRetailPrice DECIMAL(18,4), TotalRetailPriceVAT DECIMAL(18,4), TotalDiscountPrice DECIMAL(18,4), TotalDiscountPriceVAT DECIMAL(18,4), TotalServiceCharge DECIMAL(18,4), TotalServiceChargeVAT DECIMAL(18,4),
+    TotalReceiptSalePrice DECIMAL(18,4), TotalReceiptSalePriceVAT DECIMAL(18,4), TotalQty DECIMAL(18,4), TotalBill INT, TotalPax INT);
+CREATE TABLE DB_SumVoidSaleByDate LIKE DB_SumSaleByDate;
+CREATE TABLE DB_SumSaleByHour LIKE DB_SumSaleByDate;
+ALTER TABLE DB_SumSaleByHour ADD SaleHour INT NOT NULL;
+CREATE TABLE DB_SumSaleByMonth (ShopID INT NOT NULL, SaleYear INT NOT NULL, SaleMonth INT NOT NULL, TotalRetailPrice DECIMAL(18,4), TotalRetailPriceVAT DECIMAL(18,4), TotalDiscountPrice DECIMAL(18,4), TotalDiscountPriceVAT DECIMAL(18,4), TotalServiceCharge DECIMAL(18,4), TotalServiceChargeVAT DECIMAL(18,4),
+    TotalReceiptSalePrice DECIMAL(18,4), TotalReceiptSalePriceVAT DECIMAL(18,4), TotalQty DECIMAL(18,4), TotalBill INT, TotalPax INT);
+CREATE TABLE DB_SumVoidSaleByMonth LIKE DB_SumSaleByMonth;
+CREATE TABLE DB_SaleByPayment (ShopID INT NOT NULL, SaleDate DATE NOT NULL, PayTypeID INT NOT NULL, TotalAmount DECIMAL(18,4), TotalBill INT);
+CREATE TABLE DB_SumPromotionByDate (ShopID INT NOT NULL, SaleDate DATE NOT NULL, PromotionID INT NOT NULL, TotalBill INT, TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SumPromotionByMonth (ShopID INT NOT NULL, SaleYear INT NOT NULL, SaleMonth INT NOT NULL, PromotionID INT NOT NULL, TotalBill INT, TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SumVoucherByDate (ShopID INT NOT NULL, SaleDate DATE NOT NULL, VoucherTypeID INT NOT NULL, TotalBill INT, TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SumVoucherByMonth (ShopID INT NOT NULL, SaleYear INT NOT NULL, SaleMonth INT NOT NULL, VoucherTypeID INT NOT NULL, TotalBill INT, TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SaleByProductItem (ShopID INT NOT NULL, SaleDate DATE NOT NULL, ProductItemID INT NOT NULL, ProductDeptID INT, TotalQty DECIMAL(18,4), TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SaleByProductDept (ShopID INT NOT NULL, SaleDate DATE NOT NULL, ProductDeptID INT NOT NULL, ProductGroupID INT, TotalQty DECIMAL(18,4), TotalAmount DECIMAL(18,4));
+CREATE TABLE DB_SaleByProductGroup (ShopID INT NOT NULL, SaleDate DATE NOT NULL, ProductGroupID INT NOT NULL, TotalQty DECIMAL(18,4), TotalAmount DECIMAL(18,4));

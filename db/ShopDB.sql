@@ -1,9 +1,9 @@
 -- Shop database: the tables and columns that the export jobs read and write.
-CREATE TABLE PayType (TypeID INT PRIMARY KEY, DisplayName VARCHAR(100), IsSale TINYINT NOT NULL DEFAULT 1, IsVAT TINYINT NOT NULL DEFAULT 0, IsOtherReceipt TINYINT NOT NULL DEFAULT 0, IsAvailable TINYINT NOT NULL DEFAULT 1, Deleted TINYINT NOT NULL DEFAULT 0);
+CREATE TABLE PayType (TypeID INT PRIMARY KEY, DisplayName VARCHAR(100), IsSale TINYINT NOT NULL DEFAULT 1, IsVAT TINYINT NOT NULL DEFAULT 0, IsOtherReceipt TINYINT NOT NULL DEFAULT 0, IsAvailable TINYINT NOT NULL DEFAULT 1, Deleted TINYINT NOT NULL DEFAULT 0, PayTypeCode VARCHAR(50), EDCType INT NOT NULL DEFAULT 0, PayTypeOrdering INT NOT NULL DEFAULT 0);
 CREATE TABLE Export_AutoExportToCenterDBLog (DataType INT NOT NULL, ShopID INT NOT NULL, LastExportDateTime DATETIME);
 CREATE TABLE ErrorDetail (ErrorDateTime DATETIME, ErrorDetail TEXT);
 CREATE TABLE Property (YearSetting INT NOT NULL DEFAULT 1);
-CREATE TABLE ProductLevel (ProductLevelID INT PRIMARY KEY, ProductLevelCode VARCHAR(50), ProductLevelName VARCHAR(100), IsShop TINYINT NOT NULL DEFAULT 1, MasterShop INT NOT NULL DEFAULT 0, MasterShopLink INT NOT NULL DEFAULT 0, ServiceChargeType INT NOT NULL DEFAULT 0, ServiceCharge DECIMAL(18,4) NOT NULL DEFAULT 0, IsServiceChargeIncludeVAT TINYINT NOT NULL DEFAULT 0);
+CREATE TABLE ProductLevel (ProductLevelID INT PRIMARY KEY, ProductLevelCode VARCHAR(50), ProductLevelName VARCHAR(100), IsShop TINYINT NOT NULL DEFAULT 1, MasterShop INT NOT NULL DEFAULT 0, MasterShopLink INT NOT NULL DEFAULT 0, ServiceChargeType INT NOT NULL DEFAULT 0, ServiceCharge DECIMAL(18,4) NOT NULL DEFAULT 0, IsServiceChargeIncludeVAT TINYINT NOT NULL DEFAULT 0, ProductLevelOrder INT NOT NULL DEFAULT 0, Deleted TINYINT NOT NULL DEFAULT 0);
 CREATE TABLE ComputerName (ComputerID INT PRIMARY KEY, RegistrationNumber VARCHAR(50));
 CREATE TABLE DocumentType (DocumentTypeID INT NOT NULL, ShopID INT NOT NULL DEFAULT 0, ComputerID INT NOT NULL DEFAULT 0, LangID INT NOT NULL DEFAULT 1, DocumentTypeHeader VARCHAR(20), DocumentTypeName VARCHAR(100), MovementInStock INT NOT NULL DEFAULT 0);
 CREATE TABLE TableNo (TableID INT PRIMARY KEY, TableName VARCHAR(50));
@@ -49,12 +49,12 @@ CREATE TABLE Export_Sale_PaymentByOrderDetail (TransactionID INT NOT NULL, Compu
 CREATE TABLE MemberGroup (MemberGroupID INT PRIMARY KEY, MemberGroupCode VARCHAR(50), MemberGroupName VARCHAR(100));
 CREATE TABLE Members (MemberID INT PRIMARY KEY, MemberCode VARCHAR(50), MemberFirstName VARCHAR(100), MemberLastName VARCHAR(100), MemberGroupID INT NOT NULL DEFAULT 0, MemberGender INT, MemberAddress1 VARCHAR(200), MemberAddress2 VARCHAR(200), MemberCity VARCHAR(100),
     MemberProvince INT, MemberZipCode VARCHAR(20), MemberTelephone VARCHAR(50), MemberMobile VARCHAR(50), MemberFax VARCHAR(50), MemberEmail VARCHAR(100), MemberBirthDay DATE, MemberExpiration DATE, MemberIDNumber VARCHAR(50), InsertAtProductLevelID INT NOT NULL DEFAULT 0, InputDate DATETIME, UpdateDate DATETIME);
-CREATE TABLE PromotionPriceGroup (PriceGroupID INT PRIMARY KEY, PromotionPriceName VARCHAR(100));
+CREATE TABLE PromotionPriceGroup (PriceGroupID INT PRIMARY KEY, PromotionCode VARCHAR(50), PromotionPriceName VARCHAR(100));
 CREATE TABLE CreditCardType (CCTypeID INT PRIMARY KEY, CreditCardType VARCHAR(50));
 CREATE TABLE BankName (BankNameID INT PRIMARY KEY, BankName VARCHAR(100));
 CREATE TABLE SessionEndDayDetail (ProductLevelID INT NOT NULL, SessionDate DATE NOT NULL, IsEndDay TINYINT NOT NULL DEFAULT 0);
 CREATE TABLE Export_Sale_AutoExportToCenterDBLog (ProductLevelID INT NOT NULL, SaleDate DATE NOT NULL, ExportDateTime DATETIME);
-CREATE TABLE VoucherDetail (VoucherTypeID INT PRIMARY KEY, VoucherTypeName VARCHAR(100));
+CREATE TABLE VoucherDetail (VoucherTypeID INT PRIMARY KEY, VoucherHeader VARCHAR(50), VoucherTypeName VARCHAR(100));
 CREATE TABLE PayByVoucher (TransactionID INT NOT NULL, ComputerID INT NOT NULL, VoucherTypeID INT NOT NULL, CouponVoucherNo VARCHAR(50), ReferenceNo VARCHAR(50), TypeID INT NOT NULL DEFAULT 0, UsedAmount DECIMAL(18,4) NOT NULL DEFAULT 0, PriceGroupID INT NOT NULL DEFAULT 0);
 CREATE TABLE PayByVoucherFront LIKE PayByVoucher;
 CREATE TABLE Vendors (VendorID INT PRIMARY KEY, VendorCode VARCHAR(50), VendorName VARCHAR(100));

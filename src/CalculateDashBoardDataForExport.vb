@@ -74,15 +74,13 @@ Module CalculateDashBoardDataForExport
         ' and rebuilt.
         startMonth = startDate.AddDays(1 - startDate.Day)
         startMonthForMySQL = FormatDateForMySQL(startMonth)
-        ' endDate.AddDays(-endDate.Day) is the last day of the month before endDate's month.
-        ' AddMonths(1) then carries it back into endDate's month, clamped to that month's length.
-        ' endMonth therefore always falls on day 28 to 31 of endDate's own month. Example: with
-        ' endDate on the 20th after a 30-day month, endTranDate is that 30th and endMonth is the
-        ' 30th of endDate's month.
-        endTranDate = endDate.AddDays(-endDate.Day)
+        ' endTranDate is the first day of endDate's month and endMonth the last day of that month,
+        ' so the month sections read every day of the months they delete and rebuild. Example: with
+        ' endDate on 20 December, endMonth is 31 December.
+        endTranDate = endDate.AddDays(1 - endDate.Day)
         ' endMonth is never the 1st. So every month loop below that runs while tranDate < endMonth
         ' takes endDate's month as its last step.
-        endMonth = endTranDate.AddMonths(1)
+        endMonth = endTranDate.AddMonths(1).AddDays(-1)
         endMonthForMySQL = FormatDateForMySQL(endMonth)
         ' Taken from the center server clock and recorded together with nowExportDate in the
         ' export log row.

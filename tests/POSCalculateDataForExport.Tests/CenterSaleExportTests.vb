@@ -7,7 +7,7 @@ Public Class CenterSaleExportTests
     Private Sub AddCenterShop()
         AddTwoSales()
         Exec(center, "INSERT INTO Export_Sale_Setting VALUES (2, 0)")
-        Exec(shop, "INSERT INTO PromotionPriceGroup VALUES (3, 'Soup deal')")
+        Exec(shop, "INSERT INTO PromotionPriceGroup(PriceGroupID, PromotionPriceName) VALUES (3, 'Soup deal')")
         Exec(shop, "INSERT INTO CreditCardType VALUES (1, 'VISA')")
         Exec(shop, "INSERT INTO MemberGroup VALUES (1, 'MG1', 'Gold')")
         Exec(shop, "INSERT INTO Members(MemberID, MemberCode, MemberFirstName, MemberLastName, MemberGroupID) VALUES (9, 'M9', 'Ann', 'Lee', 1)")

@@ -5,8 +5,8 @@ Public Class CouponVoucherExportTests
 
     Private Sub AddVoucherPayments()
         AddTwoSales()
-        Exec(shop, "INSERT INTO VoucherDetail VALUES (1, 'Gift voucher'), (2, 'Coupon')")
-        Exec(shop, "INSERT INTO PromotionPriceGroup VALUES (3, 'Soup deal')")
+        Exec(shop, "INSERT INTO VoucherDetail(VoucherTypeID, VoucherTypeName) VALUES (1, 'Gift voucher'), (2, 'Coupon')")
+        Exec(shop, "INSERT INTO PromotionPriceGroup(PriceGroupID, PromotionPriceName) VALUES (3, 'Soup deal')")
         Exec(shop, "INSERT INTO PayByVoucher VALUES (1, 1, 1, 'GV-1', 'R1', 0, 50, 0), (1, 1, 2, 'CP-7', NULL, 1, 20, 3), (2, 1, 1, 'GV-2', '', 0, 30, 0)")
     End Sub
 

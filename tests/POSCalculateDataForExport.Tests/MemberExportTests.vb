@@ -16,7 +16,7 @@ Public Class MemberExportTests
         Exec(shop, "INSERT INTO RewardPointType VALUES (1, 'Sale points')")
         Exec(shop, "INSERT INTO RewardPointSummary VALUES (9, 120, '2026-12-05 11:00'), (10, 5, '2026-11-01 11:00')")
         Exec(shop, "INSERT INTO RewardPointHistory VALUES (1, 1, 9, '2026-12-05 11:00', 100, 1, 1, 1, 'RC2612/000001', 1, '', '2026-12-05 11:00'), (2, 1, 9, '2026-12-06 11:00', 20, 1, 2, 1, 'RC2612/000002', 1, NULL, '2026-12-06 11:00')")
-        Exec(shop, "INSERT INTO VoucherDetail VALUES (1, 'Gift voucher')")
+        Exec(shop, "INSERT INTO VoucherDetail(VoucherTypeID, VoucherTypeName) VALUES (1, 'Gift voucher')")
         Exec(shop, "INSERT INTO Products(ProductID, ProductCode, ProductName, ProductDeptID) VALUES (1, 'P1', 'Rice', 1)")
         Exec(shop, "INSERT INTO RedeemPointSetting VALUES (1, 'Free rice', 1), (2, 'Voucher 100', 2)")
         Exec(shop, "INSERT INTO RedeemPointOrderTransaction(TransactionID, ComputerID, ReceiptID, ReceiptYear, ReceiptMonth, DocType, TotalRedeemPoint, AfterRedeemPoint, RedeemDate, RedeemDateTime, ShopID, MemberID) VALUES (5, 1, 3, 2026, 12, 20, 60, 60, '2026-12-07', '2026-12-07 12:00', 1, 9)")
