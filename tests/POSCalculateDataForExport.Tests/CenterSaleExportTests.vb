@@ -58,12 +58,7 @@ Public Class CenterSaleExportTests
     <Fact>
     Public Sub AFailedTransactionIsLoggedAsAFailure()
         AddCenterShop()
-        Exec(center, "ALTER TABLE Sale_PaymentDetail RENAME COLUMN BankName TO BankNameAway")
-        Try
-            Assert.False(POSCalculateDataForExport.CalculateDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, logFolder, resultText))
-        Finally
-            Exec(center, "ALTER TABLE Sale_PaymentDetail RENAME COLUMN BankNameAway TO BankName")
-        End Try
+        WhileRenamed(center, "Sale_PaymentDetail", "BankName", Sub() Assert.False(POSCalculateDataForExport.CalculateDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, logFolder, resultText)))
 
         Assert.StartsWith("Calculate Data For Export Failed For TransactionID = 1, ComputerID = 1", resultText)
         Assert.Equal({"1|0"}, Rows(center, "SELECT DataType, Success FROM ExporttoCenterDB_Log WHERE Remark = '" & resultText.Replace("\", "\\").Replace("'", "''") & "'"))

@@ -42,12 +42,7 @@ Public Class CouponVoucherExportTests
         Assert.Equal({"3"}, Rows(center, "SELECT COUNT(*) FROM Sale_UseCouponVoucher"))
         Assert.Equal({"6|0|1"}, Rows(shop, "SELECT DataType, ShopID, DATE(LastExportDateTime) = CURDATE() FROM Export_AutoExportToCenterDBLog"))
 
-        Exec(shop, "RENAME TABLE VoucherDetail TO VoucherDetailAway")
-        Try
-            Assert.False(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAutoExport_ForCenterDB(dbUtil, shop, center, 1, logFolder, resultText))
-        Finally
-            Exec(shop, "RENAME TABLE VoucherDetailAway TO VoucherDetail")
-        End Try
+        WhileRenamed(shop, "VoucherDetail", "", Sub() Assert.False(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAutoExport_ForCenterDB(dbUtil, shop, center, 1, logFolder, resultText)))
         Assert.Contains("Export Use Coupon/ Voucher For AutoExport Failed : ", IO.File.ReadAllText(IO.Directory.GetFiles(logFolder).Single()))
     End Sub
 End Class

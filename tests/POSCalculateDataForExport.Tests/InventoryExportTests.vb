@@ -63,12 +63,7 @@ Public Class InventoryExportTests
         AddDocuments()
         Assert.True(POSCalculateDataForExport.CalculateInventoryDataForExportForOneDocument_ForCenterDB(dbUtil, shop, center, 1, 1, "", resultText), resultText)
         Exec(shop, "UPDATE DocDetail SET ProductNetPrice = 100 WHERE DocumentID = 1")
-        Exec(center, "ALTER TABLE Inventory_Document RENAME COLUMN VendorName TO VendorNameAway")
-        Try
-            Assert.False(POSCalculateDataForExport.CalculateInventoryDataForExportForOneDocument_ForCenterDB(dbUtil, shop, center, 1, 1, "", resultText))
-        Finally
-            Exec(center, "ALTER TABLE Inventory_Document RENAME COLUMN VendorNameAway TO VendorName")
-        End Try
+        WhileRenamed(center, "Inventory_Document", "VendorName", Sub() Assert.False(POSCalculateDataForExport.CalculateInventoryDataForExportForOneDocument_ForCenterDB(dbUtil, shop, center, 1, 1, "", resultText)))
 
         Assert.StartsWith("Calculate Inventory Data For Export Failed For DocumentID = 1, ShopID = 1", resultText)
         Assert.Equal({"1|PO2612/000007|S01||Fresh farm|30 days|250.0000|17.5000|0.7000|240.0000|16.8000"}, Rows(center, DocumentColumns))

@@ -71,12 +71,7 @@ Public Class MemberExportTests
     <Fact>
     Public Sub AFailedMemberExportIsRecordedAndReturnsFalse()
         AddMembers()
-        Exec(center, "ALTER TABLE Member_MemberDetail RENAME COLUMN ZipCode TO ZipCodeAway")
-        Try
-            Assert.False(POSCalculateDataForExport.CalculateMemberDataForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText))
-        Finally
-            Exec(center, "ALTER TABLE Member_MemberDetail RENAME COLUMN ZipCodeAway TO ZipCode")
-        End Try
+        WhileRenamed(center, "Member_MemberDetail", "ZipCode", Sub() Assert.False(POSCalculateDataForExport.CalculateMemberDataForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText)))
 
         Assert.StartsWith("Add Member Data Into DB", resultText)
         Assert.Equal({"3|0"}, Rows(center, "SELECT DataType, Success FROM ExporttoCenterDB_Log"))

@@ -32,12 +32,7 @@ Public Class PaymentTypeExportTests
     Public Sub FailureRollsBackAndRecordsTheError()
         AddPayTypes()
         Exec(center, "INSERT INTO MasterData_PaymentType(PayTypeID, PayTypeName) VALUES (7, 'Kept')")
-        Exec(center, "ALTER TABLE MasterData_PaymentType RENAME COLUMN IsStockOnly TO IsStockOnlyMissing")
-        Try
-            Assert.False(POSCalculateDataForExport.CalculatePaymentTypeForExport_ForCenterDB(dbUtil, shop, center, "", resultText))
-        Finally
-            Exec(center, "ALTER TABLE MasterData_PaymentType RENAME COLUMN IsStockOnlyMissing TO IsStockOnly")
-        End Try
+        WhileRenamed(center, "MasterData_PaymentType", "IsStockOnly", Sub() Assert.False(POSCalculateDataForExport.CalculatePaymentTypeForExport_ForCenterDB(dbUtil, shop, center, "", resultText)))
 
         Assert.StartsWith("Add Payment Data Into DB", resultText)
         Assert.Equal({"Kept"}, Rows(center, "SELECT PayTypeName FROM MasterData_PaymentType"))

@@ -44,12 +44,7 @@ Public Class SaleRuleTests
     <Fact>
     Public Sub WithoutTheExportTableNothingIsWrittenAndTheRunSucceeds()
         AddTwoSales()
-        Exec(shop, "RENAME TABLE Export_Sale_OrderTransaction TO Export_Sale_OrderTransaction_Away")
-        Try
-            Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText))
-        Finally
-            Exec(shop, "RENAME TABLE Export_Sale_OrderTransaction_Away TO Export_Sale_OrderTransaction")
-        End Try
+        WhileRenamed(shop, "Export_Sale_OrderTransaction", "", Sub() Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText)))
 
         Assert.Equal("", resultText)
         Assert.Equal({"0"}, Rows(shop, "SELECT COUNT(*) FROM Export_Sale_OrderDetail"))

@@ -55,6 +55,21 @@ Public MustInherit Class TestDatabase
         Return Query(cnn, sql).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(v) Convert.ToString(v, Globalization.CultureInfo.InvariantCulture)))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' Runs a check while a table, or with a column name one of its columns, is renamed away, and
+    ''' renames it back after.
+    ''' </summary>
+    Protected Shared Sub WhileRenamed(ByVal cnn As MySqlConnection, ByVal table As String, ByVal column As String, ByVal check As Action)
+        Dim rename As Func(Of String, String, String) = Function(fromName, toName) If(column = "", "RENAME TABLE " & fromName & " TO " & toName, "ALTER TABLE " & table & " RENAME COLUMN " & fromName & " TO " & toName)
+        Dim name As String = If(column = "", table, column)
+        Exec(cnn, rename(name, name & "Away"))
+        Try
+            check()
+        Finally
+            Exec(cnn, rename(name & "Away", name))
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         shop.Dispose()
         center.Dispose()
