@@ -19,8 +19,9 @@ Public MustInherit Class SaleShop
     End Sub
 
     ''' <summary>
-    ''' Adds a paid transaction on computer 1 with its stored totals and its lines, given as (OrderDetailID, ProductID,
-    ''' Amount, VATType, TotalRetailPrice, SalePrice), and one cash payment of the receipt total.
+    ''' Adds a paid transaction on computer 1 with its stored totals and its lines, given as
+    ''' (OrderDetailID, ProductID, Amount, VATType, TotalRetailPrice, SalePrice), and one cash payment
+    ''' of the receipt total.
     ''' </summary>
     Protected Sub AddSale(ByVal transID As Integer, ByVal saleDate As String, ByVal receiptSalePrice As Decimal, ByVal serviceCharge As Decimal, ByVal serviceChargeVAT As Decimal, ByVal transactionVAT As Decimal, ParamArray lines As Decimal()())
         Dim discount As Decimal = lines.Sum(Function(l) l(4) - l(5))
