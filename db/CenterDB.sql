@@ -2,6 +2,7 @@
 CREATE TABLE ExporttoCenterDB_Log (DataType INT NOT NULL, StartExportDateTime DATETIME, EndExportDateTime DATETIME, Remark TEXT, Success TINYINT NOT NULL);
 CREATE TABLE MasterData_PaymentType (PayTypeID INT NOT NULL, PayTypeName VARCHAR(100), IsAvailable TINYINT, IsSale TINYINT, IsVAT TINYINT, IsStockOnly TINYINT, SyncDateTime DATETIME);
 CREATE TABLE Export_Sale_Setting (NoDecimalDigitForCalculateVAT INT NOT NULL DEFAULT 2, ConvertToOriginalPayTypeID TINYINT NOT NULL DEFAULT 0);
+INSERT INTO Export_Sale_Setting VALUES (2, 0);
 CREATE TABLE Sale_OrderTransaction (TransactionID INT NOT NULL, ComputerID INT NOT NULL, ReceiptNo VARCHAR(50), TransactionName VARCHAR(100), QueueName VARCHAR(50), TransactionStatusID INT, TransactionStatusNote VARCHAR(50), OpenTime DATETIME, PaidTime DATETIME, VoidTime DATETIME, VoidReason VARCHAR(200),
     SaleMode INT, NoCustomer INT, TableID INT, TableName VARCHAR(50), ReferenceNo VARCHAR(50), SessionID INT, CloseComputerID INT, VATPercent DECIMAL(18,4), ServiceChargePercent DECIMAL(18,4), ComputerRegisterNumber VARCHAR(50),
     TotalRetailPrice DECIMAL(18,4), TotalRetailPriceBeforeVAT DECIMAL(18,4), TotalRetailPriceVAT DECIMAL(18,4), DiscountPrice DECIMAL(18,4), DiscountPriceBeforeVAT DECIMAL(18,4), DiscountPriceVAT DECIMAL(18,4), OtherIncome DECIMAL(18,4), OtherIncomeBeforeVAT DECIMAL(18,4), OtherIncomeVAT DECIMAL(18,4),

@@ -32,6 +32,7 @@ CREATE TABLE PayDetail (TransactionID INT NOT NULL, ComputerID INT NOT NULL, Pay
     SmartCardType INT NOT NULL DEFAULT 0, CreditCardType INT NOT NULL DEFAULT 0, CreditCardNo VARCHAR(50), BankName INT NOT NULL DEFAULT 0, PaidByName VARCHAR(100));
 CREATE TABLE PayDetailFront LIKE PayDetail;
 CREATE TABLE Export_Sale_Setting (NoDecimalDigitForCalculateVAT INT NOT NULL DEFAULT 2, ConvertToOriginalPayTypeID TINYINT NOT NULL DEFAULT 0);
+INSERT INTO Export_Sale_Setting VALUES (2, 0);
 CREATE TABLE Export_Sale_ShopConfigSetting (ProductLevelID INT NOT NULL, PriceIncludeServiceCharge INT NOT NULL DEFAULT 0, ServiceChargePercent DECIMAL(18,4) NOT NULL DEFAULT 0, ProductDeptNotIncludeServiceCharge VARCHAR(200));
 CREATE TABLE ReportSummaryForReCreateSummary (ReCreateKey VARCHAR(50) NOT NULL, ReportTypeID INT NOT NULL, ShopID INT NOT NULL, SaleDate DATE NOT NULL);
 CREATE TABLE Export_Sale_OrderTransaction (TransactionID INT NOT NULL, ComputerID INT NOT NULL, OpenTime DATETIME, PaidTime DATETIME, ReceiptNo VARCHAR(50), TransactionName VARCHAR(100), QueueName VARCHAR(50), TransactionStatusID INT, SaleMode INT, NoCustomer INT, TableID INT, TableName VARCHAR(50), ReferenceNo VARCHAR(50),
