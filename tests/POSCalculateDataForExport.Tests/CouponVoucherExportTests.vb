@@ -5,7 +5,7 @@ Public Class CouponVoucherExportTests
 
     Private Sub AddVoucherPayments()
         AddTwoSales()
-        Exec(shop, "INSERT INTO VoucherDetail(VoucherTypeID, VoucherTypeName) VALUES (1, 'Gift voucher'), (2, 'Coupon')")
+        Exec(shop, "INSERT INTO VoucherDetail(VoucherTypeID, VoucherTypeName) VALUES (1, 'Gift voucher'), (2, 'Chef''s coupon')")
         Exec(shop, "INSERT INTO PromotionPriceGroup(PriceGroupID, PromotionPriceName) VALUES (3, 'Soup deal')")
         Exec(shop, "INSERT INTO PayByVoucher VALUES (1, 1, 1, 'GV-1', 'R1', 0, 50, 0), (1, 1, 2, 'CP-7', NULL, 1, 20, 3), (2, 1, 1, 'GV-2', '', 0, 30, 0)")
     End Sub
@@ -17,7 +17,7 @@ Public Class CouponVoucherExportTests
         Assert.True(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
         Assert.True(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
 
-        Assert.Equal({"1|Coupon|CP-7||1|20.0000|3|Soup deal|2026-12-01", "1|Gift voucher|GV-1|R1|0|50.0000|0||2026-12-01", "2|Gift voucher|GV-2||0|30.0000|0||2026-12-02"}, Rows(center, UseColumns))
+        Assert.Equal({"1|Chef's coupon|CP-7||1|20.0000|3|Soup deal|2026-12-01", "1|Gift voucher|GV-1|R1|0|50.0000|0||2026-12-01", "2|Gift voucher|GV-2||0|30.0000|0||2026-12-02"}, Rows(center, UseColumns))
         Assert.Equal({"6|1", "6|1"}, Rows(center, "SELECT DataType, Success FROM ExporttoCenterDB_Log"))
     End Sub
 
