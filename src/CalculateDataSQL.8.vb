@@ -191,7 +191,7 @@ Partial Public Class CalculateDataSQL
                    "Sum(TotalAmount) as TotalAmount, Count(*) as TotalBill, Sum(NoCustomer) as NoCustomer " & _
                    "From Sale_OrderTransaction Where SaleDate >= " & startDate & " AND SaleDate <= " & endDate & _
                    " AND TransactionStatusID IN (" & transactionStatusSaleList & ") " & groupOfShopIDFilter & _
-                   " Group By ShopID, SaleDate, Hour(PaidTime), " & transactionStatusSaleStr & " "
+                   " Group By ShopID, SaleDate, IF(Date(PaidTime) > SaleDate, Hour(PaidTime) + 24, Hour(PaidTime)), " & transactionStatusSaleStr & " "
 
 
         GetDashBoardSummarySaleByHour = dbUtil.List(sqlSelect, objCnn, objTrans)

@@ -41,6 +41,20 @@ Public Class DashBoardExportTests
     End Sub
 
     <Fact>
+    Public Sub SaleByHourKeepsABillPaidAfterMidnightApartFromTheSameHourOfItsSaleDay()
+        AddShop()
+        Exec(center, "INSERT INTO Export_Sale_Setting VALUES (2, 0)")
+        AddSale(1, "2026-12-01", 25, 0, 0, 1.64D, {1, 1, 1, 1, 25, 25})
+        AddSale(2, "2026-12-01", 341, 0, 0, 22.31D, {1, 1, 1, 1, 341, 341})
+        Exec(shop, "UPDATE OrderTransaction SET PaidTime = IF(TransactionID = 1, '2026-12-01 00:20', '2026-12-02 00:40')")
+        Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
+
+        Assert.True(POSCalculateDataForExport.CalculateDashBoardSummarySaleForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/20/2026#, 1, "", resultText), resultText)
+
+        Assert.Equal({"2026-12-01|0|25.0000|1", "2026-12-01|24|341.0000|1"}, Rows(center, "SELECT DATE_FORMAT(SaleDate, '%Y-%m-%d'), SaleHour, TotalReceiptSalePrice, TotalBill FROM DB_SumSaleByHour ORDER BY SaleHour"))
+    End Sub
+
+    <Fact>
     Public Sub MasterRowsReachTheDashBoardTables()
         AddShop()
         Exec(shop, "INSERT INTO ProductLevel(ProductLevelID, ProductLevelCode, ProductLevelName, ProductLevelOrder) VALUES (2, 'S02', 'Shop two', 2)")
