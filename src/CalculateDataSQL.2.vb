@@ -18,12 +18,12 @@ Partial Public Class CalculateDataSQL
         Dim exemptVATField As String = ""
 
         If HasFieldInDataTable(dtPromoDetailField, "DiscountPriceSCDExemptVAT") Then
-            exemptVATField &= ", " & discountPriceExemptVAT & " "
+            exemptVATField &= ", " & Str(discountPriceExemptVAT) & " "
         End If
 
         Return transID & ", " & transComID & ", " & orderID & ", " & _
-               typeID & ", " & priceGroupID & ", " & discountPrice & ", " & _
-                discountPriceBeforeVAT & ", " & discountPriceVAT & ", " & _
+               typeID & ", " & priceGroupID & ", " & Str(discountPrice) & ", " & _
+                Str(discountPriceBeforeVAT) & ", " & Str(discountPriceVAT) & ", " & _
                 saleDate & ", " & shopID & exemptVATField & " "
 
     End Function
@@ -65,12 +65,12 @@ Partial Public Class CalculateDataSQL
         End If
 
         If HasFieldInDataTable(dtPromoDetailField, "DiscountPriceSCDExemptVAT") Then
-            sqlExecute &= ", " & discountPriceExemptVAT & " "
+            sqlExecute &= ", " & Str(discountPriceExemptVAT) & " "
         End If
 
         Return transID & ", " & transComID & ", " & orderID & ", " & _
-               typeID & ", " & promoID & ", '" & ReplaceSuitableStringForSQL(promoName) & "', " & discountPrice & ", " & _
-                discountPriceBeforeVAT & ", " & discountPriceVAT & ", " & _
+               typeID & ", " & promoID & ", '" & ReplaceSuitableStringForSQL(promoName) & "', " & Str(discountPrice) & ", " & _
+                Str(discountPriceBeforeVAT) & ", " & Str(discountPriceVAT) & ", " & _
                 saleDate & ", " & shopID & sqlExecute & " "
 
     End Function
@@ -104,8 +104,8 @@ Partial Public Class CalculateDataSQL
                                                            ByVal creditCardNo As String, ByVal paymentNote As String, ByVal saleDate As String, ByVal shopID As Integer) As String
 
         Return transID & ", " & transComID & ", " & orderID & ", " & payDetailID & ", " & productID & ", '" & ReplaceSuitableStringForSQL(productName) & "', " & _
-               productSetType & ", " & payTypeID & ", " & payPrice & ", " & _
-               payPriceBeforeVAT & ", " & payPriceVAT & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
+               productSetType & ", " & payTypeID & ", " & Str(payPrice) & ", " & _
+               Str(payPriceBeforeVAT) & ", " & Str(payPriceVAT) & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
                saleDate & ", " & shopID & " "
 
     End Function
@@ -143,8 +143,8 @@ Partial Public Class CalculateDataSQL
         End If
 
         Return transID & ", " & transComID & ", " & orderID & ", " & payDetailID & ", " & productID & ", '" & ReplaceSuitableStringForSQL(productCode) & "', '" & ReplaceSuitableStringForSQL(productName) & "', " & _
-            productSetType & ", " & amount & ", " & saleMode & ", " & payTypeID & ", " & payPrice & ", " & _
-            payPriceBeforeVAT & ", " & payPriceVAT & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
+            productSetType & ", " & Str(amount) & ", " & saleMode & ", " & payTypeID & ", " & Str(payPrice) & ", " & _
+            Str(payPriceBeforeVAT) & ", " & Str(payPriceVAT) & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
             saleDate & ", " & shopID & sqlExtend & " "
 
     End Function
@@ -177,8 +177,8 @@ Partial Public Class CalculateDataSQL
                                            ByVal creditCardNo As String, ByVal paymentNote As String, ByVal saleDate As String, ByVal shopID As Integer) As String
 
         Return transID & ", " & transComID & ", " & payDetailID & ", " & _
-                payTypeID & ", " & payPrice & ", " & _
-                payPriceBeforeVAT & ", " & payPriceVAT & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
+                payTypeID & ", " & Str(payPrice) & ", " & _
+                Str(payPriceBeforeVAT) & ", " & Str(payPriceVAT) & ", " & creditCardType & ", '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
                 saleDate & ", " & shopID & " "
 
     End Function
@@ -214,8 +214,8 @@ Partial Public Class CalculateDataSQL
         End If
 
         Return transID & ", " & transComID & ", " & payDetailID & ", " & _
-            payTypeID & ", '" & ReplaceSuitableStringForSQL(payTypeName) & "', " & payPrice & ", " & _
-            payPriceBeforeVAT & ", " & payPriceVAT & ", " & creditCardTypeID & ", '" & ReplaceSuitableStringForSQL(creditCardType) & "', '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(bankName) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
+            payTypeID & ", '" & ReplaceSuitableStringForSQL(payTypeName) & "', " & Str(payPrice) & ", " & _
+            Str(payPriceBeforeVAT) & ", " & Str(payPriceVAT) & ", " & creditCardTypeID & ", '" & ReplaceSuitableStringForSQL(creditCardType) & "', '" & ReplaceSuitableStringForSQL(creditCardNo) & "', '" & ReplaceSuitableStringForSQL(bankName) & "', '" & ReplaceSuitableStringForSQL(paymentNote) & "', " & _
             originalPayTypeID & ", '" & ReplaceSuitableStringForSQL(originalPayTypeName) & "', " & _
             saleDate & ", " & shopID & ", " & transStatus & ", '" & ReplaceSuitableStringForSQL(transStatusNote) & "' " & sqlExtend & " "
 
@@ -277,16 +277,16 @@ Partial Public Class CalculateDataSQL
         Dim exemptVATField As String = ""
 
         If POSUtilSQL.IsFieldNameExist(dtTransactionField, "TransactionExemptVAT") Then
-            exemptVATField &= ", " & transExemptVAT & ", " & totalRetailPriceExemptVAT & ", " & discountPriceExemptVAT & " "
+            exemptVATField &= ", " & Str(transExemptVAT) & ", " & Str(totalRetailPriceExemptVAT) & ", " & Str(discountPriceExemptVAT) & " "
         End If
 
         Return transID & ", " & transComID & ", " & openTime & ", " & paidTime & ", '" & ReplaceSuitableStringForSQL(receiptNo) & "', '" & _
                ReplaceSuitableStringForSQL(transName) & "', '" & ReplaceSuitableStringForSQL(queueName) & "', " & transStatusID & ", " & saleMode & ", " & _
-               noCustomer & ", " & tableID & ", '" & ReplaceSuitableStringForSQL(tableName) & "', '" & ReplaceSuitableStringForSQL(referenceNo) & "', " & closeComputerID & ", " & vatPercent & ", " & _
-               serviceChargePercent & ", '" & ReplaceSuitableStringForSQL(computerRegisterNo) & "', " & totalRetailPrice & ", " & totalRetailPriceBeforeVAT & ", " & _
-               totalRetailPriceVAT & ", " & discountPrice & ", " & discountPriceBeforeVAT & ", " & discountPriceVAT & ", " & otherIncome & ", " & _
-               otherIncomeBeforeVAT & ", " & otherIncomeVAT & ", " & serviceCharge & ", " & serviceChargeBeforeVAT & ", " & serviceChargeVAT & ", " & receiptSalePrice & ", " & _
-               receiptSalePriceBeforeVAT & ", " & receiptSalePriceVAT & ", " & totalAmount & ", " & transVAT & ", " & transVATAble & ", " & _
+               noCustomer & ", " & tableID & ", '" & ReplaceSuitableStringForSQL(tableName) & "', '" & ReplaceSuitableStringForSQL(referenceNo) & "', " & closeComputerID & ", " & Str(vatPercent) & ", " & _
+               Str(serviceChargePercent) & ", '" & ReplaceSuitableStringForSQL(computerRegisterNo) & "', " & Str(totalRetailPrice) & ", " & Str(totalRetailPriceBeforeVAT) & ", " & _
+               Str(totalRetailPriceVAT) & ", " & Str(discountPrice) & ", " & Str(discountPriceBeforeVAT) & ", " & Str(discountPriceVAT) & ", " & Str(otherIncome) & ", " & _
+               Str(otherIncomeBeforeVAT) & ", " & Str(otherIncomeVAT) & ", " & Str(serviceCharge) & ", " & Str(serviceChargeBeforeVAT) & ", " & Str(serviceChargeVAT) & ", " & Str(receiptSalePrice) & ", " & _
+               Str(receiptSalePriceBeforeVAT) & ", " & Str(receiptSalePriceVAT) & ", " & Str(totalAmount) & ", " & Str(transVAT) & ", " & Str(transVATAble) & ", " & _
                saleDate & ", " & shopID & ", " & updateDate & exemptVATField & " "
 
     End Function

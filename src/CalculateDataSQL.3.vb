@@ -37,20 +37,20 @@ Partial Public Class CalculateDataSQL
 
         Dim addString1 As String = ""
         If IsFieldNameExist(dtTransactionField, "TransactionExemptVAT") Then
-            addString1 &= ", " & transExemptVAT & ", " & totalRetailPriceExemptVAT & ", " & discountPriceExemptVAT & " "
+            addString1 &= ", " & Str(transExemptVAT) & ", " & Str(totalRetailPriceExemptVAT) & ", " & Str(discountPriceExemptVAT) & " "
         End If
 
         Dim strSQL As String = transID & ", " & transComID & ", '" & ReplaceSuitableStringForSQL(receiptNo) & "', '" & ReplaceSuitableStringForSQL(transName) & "', '" & ReplaceSuitableStringForSQL(queueName) & "', " & _
                                transStatusID & ", '" & ReplaceSuitableStringForSQL(transStatusNote) & "', " & openTime & ", " & paidTime & ", " & _
                                voidTime & ", '" & ReplaceSuitableStringForSQL(voidReason) & "', " & saleMode & ", " & noCustomer & ", " & tableID & ", '" & ReplaceSuitableStringForSQL(tableName) & "', '" & _
                                ReplaceSuitableStringForSQL(referenceNo) & "', " & sessionID & ", " & closeComputerID & ", " & _
-                               vatPercent & ", " & serviceChargePercent & ", '" & ReplaceSuitableStringForSQL(computerRegisterNo) & "', " & _
-                               totalRetailPrice & ", " & totalRetailPriceBeforeVAT & ", " & totalRetailPriceVAT & ", " & _
-                               discountPrice & ", " & discountPriceBeforeVAT & ", " & discountPriceVAT & ", " & _
-                               otherIncome & ", " & otherIncomeBeforeVAT & ", " & otherIncomeVAT & ", " & _
-                               serviceCharge & ", " & serviceChargeBeforeVAT & ", " & serviceChargeVAT & ", " & _
-                               receiptSalePrice & ", " & receiptSalePriceBeforeVAT & ", " & receiptSalePriceVAT & ", " & _
-                               totalAmount & ", " & transVAT & ", " & transVATAble & ", " & _
+                               Str(vatPercent) & ", " & Str(serviceChargePercent) & ", '" & ReplaceSuitableStringForSQL(computerRegisterNo) & "', " & _
+                               Str(totalRetailPrice) & ", " & Str(totalRetailPriceBeforeVAT) & ", " & Str(totalRetailPriceVAT) & ", " & _
+                               Str(discountPrice) & ", " & Str(discountPriceBeforeVAT) & ", " & Str(discountPriceVAT) & ", " & _
+                               Str(otherIncome) & ", " & Str(otherIncomeBeforeVAT) & ", " & Str(otherIncomeVAT) & ", " & _
+                               Str(serviceCharge) & ", " & Str(serviceChargeBeforeVAT) & ", " & Str(serviceChargeVAT) & ", " & _
+                               Str(receiptSalePrice) & ", " & Str(receiptSalePriceBeforeVAT) & ", " & Str(receiptSalePriceVAT) & ", " & _
+                               Str(totalAmount) & ", " & Str(transVAT) & ", " & Str(transVATAble) & ", " & _
                                saleDate & ", " & shopID & ", '" & ReplaceSuitableStringForSQL(shopCode) & "', '" & ReplaceSuitableStringForSQL(shopName) & "', " & memberID & ", '" & _
                                ReplaceSuitableStringForSQL(memberCode) & "', '" & ReplaceSuitableStringForSQL(memberGroupCode) & "', '" & ReplaceSuitableStringForSQL(memberGroupName) & "', '" & _
                                ReplaceSuitableStringForSQL(memberFirstName) & "', '" & ReplaceSuitableStringForSQL(memberLastName) & "', " & _

@@ -235,8 +235,7 @@ Partial Public Class CalculateDataSQL
         Dim strSQL As String
         ' Text values are passed through ReplaceSuitableStringForSQL and wrapped in single quotes.
         ' Date values are inserted unquoted, so callers pass ready SQL literals or NULL. Decimals
-        ' are converted with the current culture, which must use a period as the decimal separator
-        ' or the value count breaks.
+        ' go through Str, which writes a period as the decimal separator whatever the culture.
         strSQL = docID & ", " & docShopID & ", " & docType & ", '" & ReplaceSuitableStringForSQL(docTypeName) & "', '" & _
                  ReplaceSuitableStringForSQL(docNo) & "', " & invID & ", '" & ReplaceSuitableStringForSQL(invCode) & "', '" & _
                  ReplaceSuitableStringForSQL(invName) & "', " & fromInvID & ", '" & ReplaceSuitableStringForSQL(fromInvCode) & "', '" & _
@@ -247,8 +246,8 @@ Partial Public Class CalculateDataSQL
                  termOfPaymentID & ", '" & ReplaceSuitableStringForSQL(termOfPayment) & "', " & dueDate & ", '" & _
                  ReplaceSuitableStringForSQL(refDocNo) & "', " & refDocID & ", " & refDocShopID & ", " & vendorID & ", '" & _
                  ReplaceSuitableStringForSQL(vendorCode) & "', '" & ReplaceSuitableStringForSQL(vendorName) & "', " & _
-                 taxPercent & ", " & totalPriceBeforeVAT & ", " & totalPriceVAT & ", " & _
-                 discountPriceBeforeVAT & ", " & discountPriceVAT & ", " & netPriceBeforeVAT & ", " & netPriceVAT & ", " & _
+                 Str(taxPercent) & ", " & Str(totalPriceBeforeVAT) & ", " & Str(totalPriceVAT) & ", " & _
+                 Str(discountPriceBeforeVAT) & ", " & Str(discountPriceVAT) & ", " & Str(netPriceBeforeVAT) & ", " & Str(netPriceVAT) & ", " & _
                  inputDate & ", " & approveDate & ", " & cancelDate & ", " & updateDate & " "
         Return strSQL
     End Function
@@ -324,10 +323,10 @@ Partial Public Class CalculateDataSQL
                  materialDeptID & ", '" & ReplaceSuitableStringForSQL(materialDeptCode) & "', '" & _
                  ReplaceSuitableStringForSQL(materialDeptName) & "', " & materialID & ", '" & _
                  ReplaceSuitableStringForSQL(materialCode) & "', '" & ReplaceSuitableStringForSQL(materialName) & "'," & _
-                 pricePerUnit & ", " & amount & ", " & taxType & ", " & retailPriceBeforeTax & ", " & retailPriceTax & ", " & _
-                 discountPriceBeforeTax & ", " & discountPriceTax & ", " & netPriceBeforeTax & ", " & netPriceTax & ", " & _
-                 unitSmallAmount & ", " & unitID & ", '" & ReplaceSuitableStringForSQL(unitName) & "', " & _
-                 unitSmallID & ", '" & ReplaceSuitableStringForSQL(unitSmallName) & "', " & unitRatio & ", " & _
+                 Str(pricePerUnit) & ", " & Str(amount) & ", " & taxType & ", " & Str(retailPriceBeforeTax) & ", " & Str(retailPriceTax) & ", " & _
+                 Str(discountPriceBeforeTax) & ", " & Str(discountPriceTax) & ", " & Str(netPriceBeforeTax) & ", " & Str(netPriceTax) & ", " & _
+                 Str(unitSmallAmount) & ", " & unitID & ", '" & ReplaceSuitableStringForSQL(unitName) & "', " & _
+                 unitSmallID & ", '" & ReplaceSuitableStringForSQL(unitSmallName) & "', " & Str(unitRatio) & ", " & _
                  extraValue1 & ", " & extraValue2 & ", " & extraValue3 & ", " & extraValue4 & ", " & extraValue5 & ", '" & _
                  ReplaceSuitableStringForSQL(extraText1) & "', '" & ReplaceSuitableStringForSQL(extraText2) & "', '" & _
                  ReplaceSuitableStringForSQL(extraText3) & "', '" & ReplaceSuitableStringForSQL(extraText4) & "', '" & _

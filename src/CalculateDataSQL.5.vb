@@ -102,7 +102,7 @@ Partial Public Class CalculateDataSQL
         ' AddDataForExportMember_RewardPointHistory_ForCenterDB.
         Dim result As String = "'" & historyID & "', " & histComID & ", " & memberID & ", '" & _
                                 ReplaceSuitableStringForSQL(memberCode) & "', '" & ReplaceSuitableStringForSQL(firstName) & "', '" & ReplaceSuitableStringForSQL(lastName) & "', " & _
-                                pointDate & ", " & totalPoint & ", " & shopID & ", '" & ReplaceSuitableStringForSQL(shopCode) & "', '" & _
+                                pointDate & ", " & Str(totalPoint) & ", " & shopID & ", '" & ReplaceSuitableStringForSQL(shopCode) & "', '" & _
                                 ReplaceSuitableStringForSQL(shopName) & "', " & transID & ", " & transComID & ", '" & ReplaceSuitableStringForSQL(receiptNo) & "', " & pointType & ", '" & ReplaceSuitableStringForSQL(pointTypeDescription) & "', '" & _
                                 ReplaceSuitableStringForSQL(reason) & "', " & insertAtHQDateTime & ", " & syncDateTime & " "
         Return result
@@ -126,7 +126,7 @@ Partial Public Class CalculateDataSQL
         ' UpdateDate, SyncDateTime. The dates arrive already formatted as SQL.
         Dim result As String = memberID & ", '" & ReplaceSuitableStringForSQL(memberCode) & "', '" & _
                                 ReplaceSuitableStringForSQL(firstName) & "', '" & ReplaceSuitableStringForSQL(lastName) & "', " & _
-                                totalPoint & ", " & updateDate & ", " & syncDateTime & " "
+                                Str(totalPoint) & ", " & updateDate & ", " & syncDateTime & " "
         Return result
     End Function
 
@@ -183,7 +183,7 @@ Partial Public Class CalculateDataSQL
         ' AddDataForExportSale_UseCouponVoucher_CenterDB. saleDate and syncDateTime are inserted
         ' unquoted.
         Dim result As String = transID & ", " & transComID & ", " & voucherID & ", " & voucherTypeID & ", '" & _
-                               ReplaceSuitableStringForSQL(voucherTypeName) & "', '" & ReplaceSuitableStringForSQL(voucherNumber) & "', '" & ReplaceSuitableStringForSQL(referenceNo) & "', " & typeID & ", " & usedAmount & ", " & _
+                               ReplaceSuitableStringForSQL(voucherTypeName) & "', '" & ReplaceSuitableStringForSQL(voucherNumber) & "', '" & ReplaceSuitableStringForSQL(referenceNo) & "', " & typeID & ", " & Str(usedAmount) & ", " & _
                                promoID & ", '" & ReplaceSuitableStringForSQL(promoName) & "', " & saleDate & ", " & shopID & ", " & _
                                syncDateTime & " "
         Return result
@@ -253,8 +253,8 @@ Partial Public Class CalculateDataSQL
         ' voidTime, redeemDate and updateDate are unquoted, so an absent void time must be passed
         ' as NULL or a quoted literal, not as an empty string.
         Return transID & ", " & transComID & ", '" & ReplaceSuitableStringForSQL(redeemReceiptNo) & "', " & redeemTime & ", " & _
-            transStatusID & ", '" & ReplaceSuitableStringForSQL(transStatusNote) & "', " & sessionID & ", " & closeComID & ", '" & ReplaceSuitableStringForSQL(comRegisterNumber) & "', " & totalRedeemPoint & ", " & afterRedeemPoint & ", " & _
-            isForPayment & ", " & paymentAmount & ", " & payTransID & ", " & payTransComID & ", '" & ReplaceSuitableStringForSQL(paymentReceiptNo) & "', '" & ReplaceSuitableStringForSQL(redeemNote) & "', " & _
+            transStatusID & ", '" & ReplaceSuitableStringForSQL(transStatusNote) & "', " & sessionID & ", " & closeComID & ", '" & ReplaceSuitableStringForSQL(comRegisterNumber) & "', " & Str(totalRedeemPoint) & ", " & Str(afterRedeemPoint) & ", " & _
+            isForPayment & ", " & Str(paymentAmount) & ", " & payTransID & ", " & payTransComID & ", '" & ReplaceSuitableStringForSQL(paymentReceiptNo) & "', '" & ReplaceSuitableStringForSQL(redeemNote) & "', " & _
             voidTime & ", '" & ReplaceSuitableStringForSQL(voidReason) & "', " & redeemDate & ", " & shopID & ", '" & ReplaceSuitableStringForSQL(shopCode) & "', '" & ReplaceSuitableStringForSQL(shopName) & "', " & memberID & ", '" & ReplaceSuitableStringForSQL(memberCode) & "', '" & _
             ReplaceSuitableStringForSQL(memberGroupCode) & "', '" & ReplaceSuitableStringForSQL(memberGroupName) & "', '" & ReplaceSuitableStringForSQL(memberFirstName) & "', '" & ReplaceSuitableStringForSQL(memberLastName) & "', " & updateDate & " "
     End Function

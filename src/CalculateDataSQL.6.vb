@@ -52,18 +52,18 @@ Partial Public Class CalculateDataSQL
 
         ' This builds one VALUES row without its parentheses, in the same column order as the
         ' INSERT list. Text fields go through ReplaceSuitableStringForSQL and single quotes.
-        ' Numbers go in as plain text, and Decimal values are converted with the current culture's
-        ' number format.
+        ' Numbers go in as plain text, and Decimal values through Str, which writes a period as the
+        ' decimal separator whatever the culture.
         Dim sqlStr As String = _
             transID & ", " & transComID & ", " & orderID & ", " & redeemID & ", " & _
             "'" & ReplaceSuitableStringForSQL(redeemName) & "', " & productID & ", " & _
             "'" & ReplaceSuitableStringForSQL(productCode) & "', '" & ReplaceSuitableStringForSQL(productName) & "', " & _
-            amount & ", " & redeemType & ", " & _
+            Str(amount) & ", " & redeemType & ", " & _
             voucherTypeID & ", " & _
             "'" & ReplaceSuitableStringForSQL(voucherTypeName) & "', " & _
             "'" & ReplaceSuitableStringForSQL(voucherNumber) & "', " & _
-            pointPerUnit & ", " & pointPerPaymentAmount & ", " & _
-            totalPoint & ", " & paymentAmount & _
+            Str(pointPerUnit) & ", " & Str(pointPerPaymentAmount) & ", " & _
+            Str(totalPoint) & ", " & Str(paymentAmount) & _
             extraValue & " "
 
         Return sqlStr
@@ -252,7 +252,7 @@ Partial Public Class CalculateDataSQL
     Public Shared Function StringForExportProduct_ProductPrice_ForCenterDB(ByVal productPriceID As Integer, ByVal productID As Integer, ByVal productPrice As Decimal, ByVal saleMode As Integer, ByVal fromDate As String, ByVal toDate As String) As String
         'ProductPriceID, ProductID, ProductPrice, SaleMode, FromDate, ToDate
         Dim sqlStr As String = _
-            productPriceID & ", " & productID & ", " & productPrice & ", " & saleMode & ", " & _
+            productPriceID & ", " & productID & ", " & Str(productPrice) & ", " & saleMode & ", " & _
             fromDate & ", " & toDate & " "
         Return sqlStr
     End Function

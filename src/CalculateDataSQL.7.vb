@@ -208,18 +208,17 @@ Partial Public Class CalculateDataSQL
            ByVal totalPayPrice As Decimal, _
            ByVal totalBill As Integer) As String
 
-        ' Decimals are turned into text through the current culture. Under a culture whose decimal
-        ' separator is a comma, 150.75 would come out as 150,75, which adds an extra value to the
-        ' row and shifts every later column.
+        ' Decimals are turned into text through Str, which writes a period whatever the culture
+        ' and a space before a positive number, so the row keeps its value count.
         Dim sqlValues As String
         ' saleDate is written without quotes, so the caller must pass it already as a quoted SQL
         ' literal or as an expression MySQL can evaluate. A bare date would be read as numbers and
         ' minus signs. Example row: shopID 3, payTypeID 2, totalPayPrice 150.75 and totalBill 4
-        ' give "3, <saleDate>, 2, 150.75, 4 ".
+        ' give "3, <saleDate>, 2,  150.75, 4 ".
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
                     payTypeID & ", " & _
-                    totalPayPrice & ", " & _
+                    Str(totalPayPrice) & ", " & _
                     totalBill & " "
 
         Return sqlValues
@@ -274,8 +273,8 @@ Partial Public Class CalculateDataSQL
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
                     productGroupID & ", " & _
-                    totalQty & ", " & _
-                    totalPrice & " "
+                    Str(totalQty) & ", " & _
+                    Str(totalPrice) & " "
 
         Return sqlValues
     End Function
@@ -330,8 +329,8 @@ Partial Public Class CalculateDataSQL
                     "" & saleDate & ", " & _
                     productDeptID & ", " & _
                     productGroupID & ", " & _
-                    totalQty & ", " & _
-                    totalPrice & " "
+                    Str(totalQty) & ", " & _
+                    Str(totalPrice) & " "
 
         Return sqlValues
     End Function
@@ -385,8 +384,8 @@ Partial Public Class CalculateDataSQL
                     "" & saleDate & ", " & _
                     productID & ", " & _
                     productDeptID & ", " & _
-                    totalQty & ", " & _
-                    totalPrice & " "
+                    Str(totalQty) & ", " & _
+                    Str(totalPrice) & " "
 
         Return sqlValues
     End Function
@@ -438,8 +437,8 @@ Partial Public Class CalculateDataSQL
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
                     promotionID & ", " & _
-                    totalBill & ", " & _
-                    totalDisocuntPrice & " "
+                    Str(totalBill) & ", " & _
+                    Str(totalDisocuntPrice) & " "
 
         Return sqlValues
     End Function
@@ -493,8 +492,8 @@ Partial Public Class CalculateDataSQL
         sqlValues = shopID & ", " & _
                     saleYear & ", " & saleMonth & ", " & _
                     promotionID & ", " & _
-                    totalBill & ", " & _
-                    totalDisocuntPrice & " "
+                    Str(totalBill) & ", " & _
+                    Str(totalDisocuntPrice) & " "
 
         Return sqlValues
     End Function
@@ -547,8 +546,8 @@ Partial Public Class CalculateDataSQL
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
                     voucherTypeID & ", " & _
-                    totalBill & ", " & _
-                    totalDisocuntPrice & " "
+                    Str(totalBill) & ", " & _
+                    Str(totalDisocuntPrice) & " "
 
         Return sqlValues
     End Function
@@ -601,8 +600,8 @@ Partial Public Class CalculateDataSQL
         sqlValues = shopID & ", " & _
                     saleYear & ", " & saleMonth & ", " & _
                     voucherTypeID & ", " & _
-                    totalBill & ", " & _
-                    totalDisocuntPrice & " "
+                    Str(totalBill) & ", " & _
+                    Str(totalDisocuntPrice) & " "
 
         Return sqlValues
     End Function
@@ -677,15 +676,15 @@ Partial Public Class CalculateDataSQL
         ' AddDataForExportDashBoardSummaryData_SummarySaleByDate_ForCenterDB.
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
-                    totalRetailPrice & ", " & _
-                    totalRetailPriceVAT & ", " & _
-                    totalDiscountPrice & ", " & _
-                    totalDiscountPriceVAT & ", " & _
-                    totalServiceCharge & ", " & _
-                    totalServiceChargeVAT & ", " & _
-                    totalReceiptSalePrice & ", " & _
-                    totalReceiptSalePriceVAT & ", " & _
-                    totalAmount & ", " & _
+                    Str(totalRetailPrice) & ", " & _
+                    Str(totalRetailPriceVAT) & ", " & _
+                    Str(totalDiscountPrice) & ", " & _
+                    Str(totalDiscountPriceVAT) & ", " & _
+                    Str(totalServiceCharge) & ", " & _
+                    Str(totalServiceChargeVAT) & ", " & _
+                    Str(totalReceiptSalePrice) & ", " & _
+                    Str(totalReceiptSalePriceVAT) & ", " & _
+                    Str(totalAmount) & ", " & _
                     totalBill & ", " & _
                     totalPax & " "
 
@@ -756,15 +755,15 @@ Partial Public Class CalculateDataSQL
         ' SaleDate has in the daily row. totalAmount fills TotalQty here as well.
         sqlValues = shopID & ", " & _
                     saleYear & ", " & saleMonth & ", " & _
-                    totalRetailPrice & ", " & _
-                    totalRetailPriceVAT & ", " & _
-                    totalDiscountPrice & ", " & _
-                    totalDiscountPriceVAT & ", " & _
-                    totalServiceCharge & ", " & _
-                    totalServiceChargeVAT & ", " & _
-                    totalReceiptSalePrice & ", " & _
-                    totalReceiptSalePriceVAT & ", " & _
-                    totalAmount & ", " & _
+                    Str(totalRetailPrice) & ", " & _
+                    Str(totalRetailPriceVAT) & ", " & _
+                    Str(totalDiscountPrice) & ", " & _
+                    Str(totalDiscountPriceVAT) & ", " & _
+                    Str(totalServiceCharge) & ", " & _
+                    Str(totalServiceChargeVAT) & ", " & _
+                    Str(totalReceiptSalePrice) & ", " & _
+                    Str(totalReceiptSalePriceVAT) & ", " & _
+                    Str(totalAmount) & ", " & _
                     totalBill & ", " & _
                     totalPax & " "
 
@@ -835,15 +834,15 @@ Partial Public Class CalculateDataSQL
         ' no check that it falls in 0 to 23. totalAmount still fills TotalQty by position.
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & saleHour & ", " & _
-                    totalRetailPrice & ", " & _
-                    totalRetailPriceVAT & ", " & _
-                    totalDiscountPrice & ", " & _
-                    totalDiscountPriceVAT & ", " & _
-                    totalServiceCharge & ", " & _
-                    totalServiceChargeVAT & ", " & _
-                    totalReceiptSalePrice & ", " & _
-                    totalReceiptSalePriceVAT & ", " & _
-                    totalAmount & ", " & _
+                    Str(totalRetailPrice) & ", " & _
+                    Str(totalRetailPriceVAT) & ", " & _
+                    Str(totalDiscountPrice) & ", " & _
+                    Str(totalDiscountPriceVAT) & ", " & _
+                    Str(totalServiceCharge) & ", " & _
+                    Str(totalServiceChargeVAT) & ", " & _
+                    Str(totalReceiptSalePrice) & ", " & _
+                    Str(totalReceiptSalePriceVAT) & ", " & _
+                    Str(totalAmount) & ", " & _
                     totalBill & ", " & _
                     totalPax & " "
 
@@ -913,15 +912,15 @@ Partial Public Class CalculateDataSQL
         ' TotalQty position. Keep both in step with the DB_SumVoidSaleByDate column list.
         sqlValues = shopID & ", " & _
                     "" & saleDate & ", " & _
-                    totalRetailPrice & ", " & _
-                    totalRetailPriceVAT & ", " & _
-                    totalDiscountPrice & ", " & _
-                    totalDiscountPriceVAT & ", " & _
-                    totalServiceCharge & ", " & _
-                    totalServiceChargeVAT & ", " & _
-                    totalReceiptSalePrice & ", " & _
-                    totalReceiptSalePriceVAT & ", " & _
-                    totalAmount & ", " & _
+                    Str(totalRetailPrice) & ", " & _
+                    Str(totalRetailPriceVAT) & ", " & _
+                    Str(totalDiscountPrice) & ", " & _
+                    Str(totalDiscountPriceVAT) & ", " & _
+                    Str(totalServiceCharge) & ", " & _
+                    Str(totalServiceChargeVAT) & ", " & _
+                    Str(totalReceiptSalePrice) & ", " & _
+                    Str(totalReceiptSalePriceVAT) & ", " & _
+                    Str(totalAmount) & ", " & _
                     totalBill & ", " & _
                     totalPax & " "
 
@@ -992,15 +991,15 @@ Partial Public Class CalculateDataSQL
         ' TotalQty position. Keep it in step with the DB_SumVoidSaleByMonth column list.
         sqlValues = shopID & ", " & _
                     saleYear & ", " & saleMonth & ", " & _
-                    totalRetailPrice & ", " & _
-                    totalRetailPriceVAT & ", " & _
-                    totalDiscountPrice & ", " & _
-                    totalDiscountPriceVAT & ", " & _
-                    totalServiceCharge & ", " & _
-                    totalServiceChargeVAT & ", " & _
-                    totalReceiptSalePrice & ", " & _
-                    totalReceiptSalePriceVAT & ", " & _
-                    totalAmount & ", " & _
+                    Str(totalRetailPrice) & ", " & _
+                    Str(totalRetailPriceVAT) & ", " & _
+                    Str(totalDiscountPrice) & ", " & _
+                    Str(totalDiscountPriceVAT) & ", " & _
+                    Str(totalServiceCharge) & ", " & _
+                    Str(totalServiceChargeVAT) & ", " & _
+                    Str(totalReceiptSalePrice) & ", " & _
+                    Str(totalReceiptSalePriceVAT) & ", " & _
+                    Str(totalAmount) & ", " & _
                     totalBill & ", " & _
                     totalPax & " "
 

@@ -193,7 +193,7 @@ Partial Public Class CalculateDataSQL
                               ByVal salePriceVAT As Decimal, ByVal salePriceExemptVAT As Decimal, ByVal parentOrderID As Integer, ByVal saleDate As String, ByVal shopID As Integer) As String
     Dim strAdd As String = ""
     If HasFieldInDataTable(dtOrderDetailField, "TotalRetailPriceSCDExemptVAT") Then
-      strAdd = strAdd & ", " & totalRetailPriceExemptVAT & ", " & discountPriceExemptVAT & ", " & salePriceExemptVAT & " "
+      strAdd = strAdd & ", " & Str(totalRetailPriceExemptVAT) & ", " & Str(discountPriceExemptVAT) & ", " & Str(salePriceExemptVAT) & " "
     End If
     ' Values are written in the exact column order of the INSERT in
     ' AddDataForExportSale_OrderDetail, with strAdd last to match strField there. The same
@@ -203,13 +203,13 @@ Partial Public Class CalculateDataSQL
     ' quotes. Numbers are joined in as plain text.
     Dim strValue As String = transID & ", " & transComID & ", " & orderID & ", " & productID & ", '" & ReplaceSuitableStringForSQL(productCode) & "', '" & _
                 ReplaceSuitableStringForSQL(productName) & "', " & productSetType & ", " & _
-                saleMode & ", " & orderStatus & ", " & amount & ", " & pricePerUnit & ", " & vatType & ", " & hasServiceCharge & ", " & _
-                 totalRetailPrice & ", " & totalRetailPriceBeforeVAT & ", " & _
-                 totalRetailPriceVAT & ", " & discountPrice & ", " & _
-                 discountPriceBeforeVAT & ", " & _
-                 discountPriceVAT & ", " & serviceCharge & ", " & _
-                 serviceChargeBeforeVAT & ", " & serviceChargeVAT & ", " & salePrice & ", " & salePriceBeforeVAT & ", " & _
-                 salePriceVAT & ", " & parentOrderID & ", " & saleDate & ", " & shopID & strAdd & " "
+                saleMode & ", " & orderStatus & ", " & Str(amount) & ", " & Str(pricePerUnit) & ", " & vatType & ", " & hasServiceCharge & ", " & _
+                 Str(totalRetailPrice) & ", " & Str(totalRetailPriceBeforeVAT) & ", " & _
+                 Str(totalRetailPriceVAT) & ", " & Str(discountPrice) & ", " & _
+                 Str(discountPriceBeforeVAT) & ", " & _
+                 Str(discountPriceVAT) & ", " & Str(serviceCharge) & ", " & _
+                 Str(serviceChargeBeforeVAT) & ", " & Str(serviceChargeVAT) & ", " & Str(salePrice) & ", " & Str(salePriceBeforeVAT) & ", " & _
+                 Str(salePriceVAT) & ", " & parentOrderID & ", " & saleDate & ", " & shopID & strAdd & " "
     Return strValue
   End Function
   Public Shared Function AddDataForExportSale_OrderDetail_CenterDB(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction, ByVal dtOrderDetailField As DataTable, ByVal groupOfAddOrder As String, ByVal saleOrderDetailTableName As String) As Integer
@@ -254,7 +254,7 @@ Partial Public Class CalculateDataSQL
       strAdd = strAdd & ", " & updateDate & " "
     End If
     If HasFieldInDataTable(dtOrderDetailField, "TotalRetailPriceSCDExemptVAT") Then
-      strAdd = strAdd & ", " & totalRetailPriceExemptVAT & ", " & discountPriceExemptVAT & ", " & salePriceExemptVAT & " "
+      strAdd = strAdd & ", " & Str(totalRetailPriceExemptVAT) & ", " & Str(discountPriceExemptVAT) & ", " & Str(salePriceExemptVAT) & " "
     End If
     ' The column order matches AddDataForExportSale_OrderDetail_CenterDB. The parameter order does
     ' not match it: discountPriceExemptVAT comes before discountPriceVAT in the signature but is
@@ -264,13 +264,13 @@ Partial Public Class CalculateDataSQL
                 productGroupID & ", '" & ReplaceSuitableStringForSQL(productGroupCode) & "', '" & ReplaceSuitableStringForSQL(productGroupName) & "', " & _
                 productDeptID & ", '" & ReplaceSuitableStringForSQL(productDeptCode) & "', '" & ReplaceSuitableStringForSQL(productDeptName) & "', " & _
                 productID & ", '" & ReplaceSuitableStringForSQL(productCode) & "', '" & ReplaceSuitableStringForSQL(productName) & "', " & productSetType & ", " & _
-                saleMode & ", " & orderStatus & ", '" & ReplaceSuitableStringForSQL(orderStatusNote) & "', " & transStatus & ", " & amount & ", " & pricePerUnit & ", " & vatType & ", " & hasServiceCharge & ", " & _
-                 totalRetailPrice & ", " & totalRetailPriceBeforeVAT & ", " & _
-                 totalRetailPriceVAT & ", " & discountPrice & ", " & _
-                 discountPriceBeforeVAT & ", " & _
-                 discountPriceVAT & ", " & serviceCharge & ", " & _
-                 serviceChargeBeforeVAT & ", " & serviceChargeVAT & ", " & salePrice & ", " & salePriceBeforeVAT & ", " & _
-                 salePriceVAT & ", " & parentOrderID & ", " & saleDate & ", " & shopID & strAdd & " "
+                saleMode & ", " & orderStatus & ", '" & ReplaceSuitableStringForSQL(orderStatusNote) & "', " & transStatus & ", " & Str(amount) & ", " & Str(pricePerUnit) & ", " & vatType & ", " & hasServiceCharge & ", " & _
+                 Str(totalRetailPrice) & ", " & Str(totalRetailPriceBeforeVAT) & ", " & _
+                 Str(totalRetailPriceVAT) & ", " & Str(discountPrice) & ", " & _
+                 Str(discountPriceBeforeVAT) & ", " & _
+                 Str(discountPriceVAT) & ", " & Str(serviceCharge) & ", " & _
+                 Str(serviceChargeBeforeVAT) & ", " & Str(serviceChargeVAT) & ", " & Str(salePrice) & ", " & Str(salePriceBeforeVAT) & ", " & _
+                 Str(salePriceVAT) & ", " & parentOrderID & ", " & saleDate & ", " & shopID & strAdd & " "
     Return strValue
   End Function
 

@@ -18,7 +18,8 @@ Public Class CenterSaleExportTests
     Public Sub AllDayExportWritesTheLocalFiguresToTheCenterAndLogsTheRun()
         AddCenterShop()
 
-        Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, logFolder, resultText), resultText)
+        ' Under a culture with a decimal comma.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, logFolder, resultText), resultText))
         Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText), resultText)
 
         Assert.Equal(Rows(shop, "SELECT " & Figures & " FROM Export_Sale_OrderTransaction ORDER BY TransactionID"), Rows(center, "SELECT " & Figures & " FROM Sale_OrderTransaction ORDER BY TransactionID"))

@@ -15,7 +15,8 @@ Public Class CouponVoucherExportTests
         AddVoucherPayments()
 
         Assert.True(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
-        Assert.True(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
+        ' The rerun runs under a culture with a decimal comma and writes the same figures.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateUseCouponVoucherForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText))
 
         Assert.Equal({"1|Chef's coupon|CP-7||1|20.0000|3|Soup deal|2026-12-01", "1|Gift voucher|GV-1|R1|0|50.0000|0||2026-12-01", "2|Gift voucher|GV-2||0|30.0000|0||2026-12-02"}, Rows(center, UseColumns))
         Assert.Equal({"6|1", "6|1"}, Rows(center, "SELECT DataType, Success FROM ExporttoCenterDB_Log"))

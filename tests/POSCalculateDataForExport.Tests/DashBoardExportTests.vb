@@ -25,7 +25,8 @@ Public Class DashBoardExportTests
 
         ' endDate 20 December: the day sections stop there, the month sections take all December.
         Assert.True(POSCalculateDataForExport.CalculateDashBoardSummarySaleForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/20/2026#, 1, "", resultText), resultText)
-        Assert.True(POSCalculateDataForExport.CalculateDashBoardSummarySaleForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/20/2026#, 1, "", resultText), resultText)
+        ' The rerun runs under a culture with a decimal comma and writes the same figures.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateDashBoardSummarySaleForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/20/2026#, 1, "", resultText), resultText))
 
         Assert.Equal({"2026-12-01|307.0000|20.0000|28.7000|315.7000|1", "2026-12-02|150.0000|0.0000|0.0000|150.0000|1"}, Rows(center, "SELECT DATE_FORMAT(SaleDate, '%Y-%m-%d'), TotalRetailPrice, TotalDiscountPrice, TotalServiceCharge, TotalReceiptSalePrice, TotalBill FROM DB_SumSaleByDate ORDER BY SaleDate"))
         Assert.Equal({"2026-12-02|107.0000|1"}, Rows(center, "SELECT DATE_FORMAT(SaleDate, '%Y-%m-%d'), TotalReceiptSalePrice, TotalBill FROM DB_SumVoidSaleByDate"))

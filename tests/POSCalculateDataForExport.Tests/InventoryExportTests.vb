@@ -29,7 +29,8 @@ Public Class InventoryExportTests
         Exec(shop, "INSERT INTO Property VALUES (2)")
 
         Assert.True(POSCalculateDataForExport.CalculateInventoryDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
-        Assert.True(POSCalculateDataForExport.CalculateInventoryDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText)
+        ' The rerun runs under a culture with a decimal comma and writes the same figures.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateInventoryDataForExportForAllDay_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, 1, "", resultText), resultText))
 
         ' YearSetting 2 counts the year in the Buddhist era: 2026 + 543.
         Assert.Equal({"1|PO6912/000007|S01||Fresh farm|30 days|250.0000|17.5000|0.7000|240.0000|16.8000", "2|TR6912/000008|S01|W02|||300.0000|0.0000|0.0000|300.0000|0.0000"}, Rows(center, DocumentColumns))

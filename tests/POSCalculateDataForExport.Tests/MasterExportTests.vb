@@ -24,7 +24,8 @@ Public Class MasterExportTests
         AddMasters()
 
         Assert.True(POSCalculateDataForExport.CalculateProductMasterForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText)
-        Assert.True(POSCalculateDataForExport.CalculateProductMasterForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText)
+        ' The rerun runs under a culture with a decimal comma and writes the same figures.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateProductMasterForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText))
 
         Assert.Equal({"1|P1|Rice|D1|G1|1"}, Rows(center, "SELECT ProductID, ProductCode, ProductName, ProductDeptCode, ProductGroupCode, Activated FROM MasterData_Product"))
         Assert.Equal({"1|1|50.0000|1|2026-01-01", "2|1|55.0000|2|2026-01-01"}, Rows(center, "SELECT ProductPriceID, ProductID, ProductPrice, SaleMode, DATE_FORMAT(FromDate, '%Y-%m-%d') FROM MasterData_ProductPrice ORDER BY ProductPriceID"))

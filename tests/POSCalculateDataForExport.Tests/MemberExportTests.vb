@@ -39,7 +39,8 @@ Public Class MemberExportTests
     Public Sub RewardPointSummaryAndHistoryReachTheCenter()
         AddMembers()
 
-        Assert.True(POSCalculateDataForExport.CalculateRewardPointSummaryAndHistoryDataForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText)
+        ' Under a culture with a decimal comma.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateRewardPointSummaryAndHistoryDataForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText))
 
         Assert.Equal({"9|M9|Ann|120.0000"}, Rows(center, "SELECT MemberID, MemberCode, FirstName, TotalPoint FROM Member_RewardPointSummary"))
         Assert.Equal({"1|M9|100.0000|S01|RC2612/000001|Sale points", "2|M9|20.0000|S01|RC2612/000002|Sale points"}, Rows(center, "SELECT HistoryID, MemberCode, TotalRewardPoint, ShopCode, ReceiptNumber, PointTypeDescription FROM Member_RewardPointHistory ORDER BY HistoryID"))
@@ -50,7 +51,8 @@ Public Class MemberExportTests
     Public Sub ARedeemReachesTheCenterWithItsReceiptNumberAndLines()
         AddMembers()
 
-        Assert.True(POSCalculateDataForExport.CalculateRedeemDetailForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText)
+        ' Under a culture with a decimal comma.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateRedeemDetailForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText))
 
         Assert.Equal({"5|RD2612/000003|S01|M9|Gold|60.0000"}, Rows(center, "SELECT TransactionID, RedeemReceiptNo, ShopCode, MemberCode, MemberGroupName, TotalRedeemPoint FROM Member_RedeemOrderTransaction"))
         Assert.Equal({"1|Free rice|P1|1|||10.0000", "2|Voucher 100||2|Gift voucher|GV-9|50.0000"}, Rows(center, "SELECT OrderDetailID, RedeemName, ProductCode, RedeemType, VoucherTypeName, VoucherNumber, TotalPoint FROM Member_RedeemOrderDetail ORDER BY OrderDetailID"))

@@ -9,7 +9,8 @@ Public Class SaleExportTests
         AddTwoSales()
 
         Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText), resultText)
-        Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText), resultText)
+        ' The rerun runs under a culture with a decimal comma and writes the same figures.
+        UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateDataForExportForAllDay(dbUtil, shop, #12/1/2026#, #12/31/2026#, 1, resultText), resultText))
 
         Assert.Equal({"1|RC2612/000001|307.0000|286.9200|20.0800|20.0000|1.3100|28.7000|1.8800|315.7000|20.6500",
                       "2|RC2612/000002|150.0000|143.4600|6.5400|0.0000|0.0000|0.0000|0.0000|150.0000|6.5400"}, Rows(shop, HeaderColumns))

@@ -70,6 +70,19 @@ Public MustInherit Class TestDatabase
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Runs a check under a culture that writes decimals with a comma, as a caller's machine may.
+    ''' </summary>
+    Protected Shared Sub UnderCommaCulture(ByVal check As Action)
+        Dim callerCulture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            check()
+        Finally
+            Globalization.CultureInfo.CurrentCulture = callerCulture
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         shop.Dispose()
         center.Dispose()
