@@ -197,7 +197,8 @@ Partial Public Class CalculateDataSQL
             strSQL = "Select ot.*, pl.ServiceChargeType, pl.ServiceCharge, pl.IsServiceChargeIncludeVAT, c.RegistrationNumber as ComputerRegisterNumber, " & _
                         " dt.DocumentTypeHeader, t.TableName From " & otTableName & " ot INNER JOIN ProductLevel pl ON ot.ShopID = pl.ProductLevelID " & _
                         " LEFT OUTER JOIN ComputerName c ON ot.CloseComputerID = c.ComputerID " & _
-                        " LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND dt.ComputerID = ot.CloseComputerID AND dt.ShopID = 0 AND dt.LangID = 1 " & _
+                        " LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND dt.LangID = 1 AND " & _
+                        " ((dt.ComputerID = ot.CloseComputerID AND dt.ShopID = 0 AND ot.DocType = 8) OR (dt.ComputerID = 0 AND dt.ShopID = ot.ShopID AND ot.DocType <> 8)) " & _
                         " LEFT OUTER JOIN TableNo t ON ot.TableID = t.TableID " & _
                         "Where ot.TransactionID = " & transID & " AND ot.ComputerID = " & transComID
         Else
@@ -207,7 +208,8 @@ Partial Public Class CalculateDataSQL
                         " mg.MemberGroupCode, mg.MemberGroupName " & _
                         "From " & otTableName & " ot INNER JOIN ProductLevel pl ON ot.ShopID = pl.ProductLevelID " & _
                         " INNER JOIN ComputerName c ON ot.CloseComputerID = c.ComputerID " & _
-                        " LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND dt.ComputerID = ot.CloseComputerID AND dt.ShopID = 0 AND dt.LangID = 1 " & _
+                        " LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND dt.LangID = 1 AND " & _
+                        " ((dt.ComputerID = ot.CloseComputerID AND dt.ShopID = 0 AND ot.DocType = 8) OR (dt.ComputerID = 0 AND dt.ShopID = ot.ShopID AND ot.DocType <> 8)) " & _
                         " LEFT OUTER JOIN TableNo t ON ot.TableID = t.TableID " & _
                         " LEFT OUTER JOIN Members m ON ot.MemberDiscountID = m.MemberID AND ot.MemberDiscountID <> 0 " & _
                         " LEFT OUTER JOIN MemberGroup mg ON m.MemberGroupID = mg.MemberGroupID " & _

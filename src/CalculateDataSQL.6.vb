@@ -122,7 +122,8 @@ Partial Public Class CalculateDataSQL
         Dim sqlStr As String = _
                 "Select ot.ReceiptID, ot.ReceiptMonth, ot.ReceiptYear, dt.DocumentTypeHeader " & _
                 "From OrderTransaction ot " & _
-                "LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND ot.CloseComputerID = dt.ComputerID AND dt.LangID = 1 AND dt.ShopID = 0 " & _
+                "LEFT OUTER JOIN DocumentType dt ON ot.DocType = dt.DocumentTypeID AND dt.LangID = 1 AND " & _
+                " ((dt.ComputerID = ot.CloseComputerID AND dt.ShopID = 0 AND ot.DocType = 8) OR (dt.ComputerID = 0 AND dt.ShopID = ot.ShopID AND ot.DocType <> 8)) " & _
                 "Where ot.TransactionID = " & transID & " AND ot.ComputerID = " & transComID
 
         Dim dtReceipt As DataTable = dbUtil.List(sqlStr, objCnn)

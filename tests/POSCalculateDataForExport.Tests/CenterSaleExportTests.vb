@@ -36,10 +36,13 @@ Public Class CenterSaleExportTests
     <Fact>
     Public Sub OneTransactionExportSendsThatTransactionOnly()
         AddCenterShop()
+        ' Sale 2 is of a document type that the shop, not the computer, names.
+        Exec(shop, "INSERT INTO DocumentType(DocumentTypeID, ShopID, ComputerID, LangID, DocumentTypeHeader) VALUES (1, 1, 0, 1, 'IV')")
+        Exec(shop, "UPDATE OrderTransaction SET DocType = 1 WHERE TransactionID = 2")
 
         Assert.True(POSCalculateDataForExport.CalculateDataForExportForOneTransaction_ForCenterDB(dbUtil, shop, center, 2, 1, False, "", resultText), resultText)
 
-        Assert.Equal({"2|150.0000"}, Rows(center, "SELECT TransactionID, ReceiptSalePrice FROM Sale_OrderTransaction"))
+        Assert.Equal({"2|IV2612/000002|150.0000"}, Rows(center, "SELECT TransactionID, ReceiptNo, ReceiptSalePrice FROM Sale_OrderTransaction"))
         Assert.Equal({"2|1", "2|2"}, Rows(center, "SELECT TransactionID, OrderDetailID FROM Sale_OrderDetail ORDER BY OrderDetailID"))
     End Sub
 

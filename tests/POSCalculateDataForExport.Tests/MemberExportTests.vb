@@ -50,11 +50,15 @@ Public Class MemberExportTests
     <Fact>
     Public Sub ARedeemReachesTheCenterWithItsReceiptNumberAndLines()
         AddMembers()
+        ' The redeem pays for sale 4, of a document type that the shop, not the computer, names.
+        Exec(shop, "INSERT INTO DocumentType(DocumentTypeID, ShopID, ComputerID, LangID, DocumentTypeHeader) VALUES (1, 1, 0, 1, 'IV')")
+        Exec(shop, "INSERT INTO OrderTransaction(TransactionID, ComputerID, ReceiptID, ReceiptYear, ReceiptMonth, DocType, TransactionStatusID, CloseComputerID, SaleDate, ShopID) VALUES (4, 1, 4, 2026, 12, 1, 2, 1, '2026-12-07', 1)")
+        Exec(shop, "UPDATE RedeemPointOrderTransaction SET IsForPayment = 1, PayForTransactionID = 4, PayForComputerID = 1")
 
         ' Under a culture with a decimal comma.
         UnderCommaCulture(Sub() Assert.True(POSCalculateDataForExport.CalculateRedeemDetailForExport_ForCenterDB(dbUtil, shop, center, #12/1/2026#, #12/31/2026#, "", resultText), resultText))
 
-        Assert.Equal({"5|RD2612/000003|S01|M9|Gold|60.0000"}, Rows(center, "SELECT TransactionID, RedeemReceiptNo, ShopCode, MemberCode, MemberGroupName, TotalRedeemPoint FROM Member_RedeemOrderTransaction"))
+        Assert.Equal({"5|RD2612/000003|S01|M9|Gold|60.0000|IV2612/000004"}, Rows(center, "SELECT TransactionID, RedeemReceiptNo, ShopCode, MemberCode, MemberGroupName, TotalRedeemPoint, ForPaymentReceiptNo FROM Member_RedeemOrderTransaction"))
         Assert.Equal({"1|Free rice|P1|1|||10.0000", "2|Voucher 100||2|Gift voucher|GV-9|50.0000"}, Rows(center, "SELECT OrderDetailID, RedeemName, ProductCode, RedeemType, VoucherTypeName, VoucherNumber, TotalPoint FROM Member_RedeemOrderDetail ORDER BY OrderDetailID"))
     End Sub
 

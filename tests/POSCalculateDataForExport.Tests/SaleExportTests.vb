@@ -48,5 +48,11 @@ Public Class SaleExportTests
         ' Each payment is spread over the lines by their sale price with service charge: 117.70 and 198.00.
         Assert.Equal({"1|1|37.2800|2.4400", "1|2|80.4200|5.2600", "2|1|62.7200|4.1000", "2|2|135.2800|8.8500"},
                      Rows(shop, "SELECT OrderDetailID, PayDetailID, PayPrice, PayPriceVAT FROM Export_Sale_PaymentByOrderDetail ORDER BY OrderDetailID, PayDetailID"))
+
+        ' Sale 2 is of a document type that the shop, not the computer, names.
+        Exec(shop, "INSERT INTO DocumentType(DocumentTypeID, ShopID, ComputerID, LangID, DocumentTypeHeader) VALUES (1, 1, 0, 1, 'IV')")
+        Exec(shop, "UPDATE OrderTransaction SET DocType = 1 WHERE TransactionID = 2")
+        Assert.True(POSCalculateDataForExport.CalculateDataForExportForOneTransaction(dbUtil, shop, 2, 1, False, resultText), resultText)
+        Assert.Equal({"2|IV2612/000002"}, Rows(shop, "SELECT TransactionID, ReceiptNo FROM Export_Sale_OrderTransaction WHERE TransactionID = 2"))
     End Sub
 End Class
