@@ -157,9 +157,9 @@ Module CalculateSaleForExport
         If noDecimalDigit = 0 Then noDecimalDigit = 2
 
         Dim convertToOriginalPayType As Integer = 0
-        ' Without this column, conversion stays off. When it is 1, the payment list exports a
-        ' payment with a non-zero SmartCardType under that type instead of PayTypeID.
-        If dtOrderTransForCalData.Columns.Contains("ConvertToOriginalPayTypeID") Then
+        ' Without this column or a settings row, conversion stays off. When it is 1, the payment
+        ' list exports a payment with a non-zero SmartCardType under that type instead of PayTypeID.
+        If dtOrderTransForCalData.Columns.Contains("ConvertToOriginalPayTypeID") AndAlso dtOrderTransForCalData.Rows.Count > 0 Then
             convertToOriginalPayType = dtOrderTransForCalData.Rows(0).Item("ConvertToOriginalPayTypeID")
         Else
             convertToOriginalPayType = 0

@@ -41,6 +41,8 @@ Public Class SaleExportTests
             Exec(shop, "DELETE FROM " & table & " WHERE TransactionID = 1")
         Next
         Exec(shop, "INSERT INTO OrderDetailPriceCalculateTemp SELECT * FROM OrderDiscountDetail WHERE TransactionID = 1")
+        ' Without a settings row the export keeps its defaults: 2 decimal digits, no pay type conversion.
+        Exec(shop, "DELETE FROM Export_Sale_Setting")
 
         Assert.True(POSCalculateDataForExport.CalculateDataForExportForOneTransaction(dbUtil, shop, 1, 1, True, resultText), resultText)
 
