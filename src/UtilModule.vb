@@ -6,7 +6,7 @@ Imports System.Xml.Serialization
 Module UtilModule
     Friend Function WriteDataLogFile(ByVal logFolder As String, ByVal logHeader As String, ByVal logDetail As String) As Boolean
         Dim logFileName, logDateNowStr, logDirFullPath, logFullPathFileName As String
-        Dim fileStream As FileStream
+        Dim fileStream As FileStream = Nothing
         Dim logStreamWriter As StreamWriter
         Dim defaultCultureInfo As System.Globalization.CultureInfo
         Dim fileSeparate As String
@@ -47,7 +47,12 @@ Module UtilModule
             logStreamWriter.Close()
             fileStream.Close()
         Catch ex As Exception
-            ' Errors while opening or writing the file return False instead of propagating.
+            ' Errors while opening or writing the file return False instead of propagating. The
+            ' file is closed all the same, and an error while closing it is dropped too.
+            Try
+                If fileStream IsNot Nothing Then fileStream.Close()
+            Catch
+            End Try
             Return False
         End Try
 
