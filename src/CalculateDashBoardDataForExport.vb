@@ -190,10 +190,9 @@ Module CalculateDashBoardDataForExport
                     saleDate = CDate(tb.Rows(i).Item("SaleDate"))
                     sql = FormatDateForMySQL(saleDate)
 
-                    ' Rows with TransactionStatusID 2 go to the sale table and every other status
-                    ' goes to the void table. Any new status value therefore lands in the void
-                    ' figures.
-                    If tb.Rows(i).Item("TransactionStatusID") = 2 Then
+                    ' Sale rows go to the sale table and every other status goes to the void
+                    ' table. Any new status value therefore lands in the void figures.
+                    If tb.Rows(i).Item("TransactionStatusID") = Sale.Sale_OrderTransaction_Info.enumStatus.Sale Then
                         strInsertQuery.Append("(" & StringForExportDashBoardSummaryData_SummarySaleByDate_ForCenterDB( _
                                                 CInt(tb.Rows(i).Item("ShopID")), sql, _
                                                 CDec(tb.Rows(i).Item("TotalRetailPrice")), _
@@ -312,7 +311,7 @@ Module CalculateDashBoardDataForExport
                         Exit For
                     End If
 
-                    If tb.Rows(i).Item("TransactionStatusID") = 2 Then
+                    If tb.Rows(i).Item("TransactionStatusID") = Sale.Sale_OrderTransaction_Info.enumStatus.Sale Then
                         strInsertQuery.Append("(" & StringForExportDashBoardSummaryData_SummarySaleByMonth_ForCenterDB( _
                                                   CInt(tb.Rows(i).Item("ShopID")), _
                                                   CInt(tb.Rows(i).Item("SaleYear")), _
@@ -398,9 +397,9 @@ Module CalculateDashBoardDataForExport
                     saleDate = CDate(tb.Rows(i).Item("SaleDate"))
                     sql = FormatDateForMySQL(saleDate)
 
-                    ' Only rows with TransactionStatusID 2 are kept for the hour table. Other
-                    ' statuses are dropped, since no void-by-hour table is written in this run.
-                    If tb.Rows(i).Item("TransactionStatusID") = 2 Then
+                    ' Only sale rows are kept for the hour table. Other statuses are dropped,
+                    ' since no void-by-hour table is written in this run.
+                    If tb.Rows(i).Item("TransactionStatusID") = Sale.Sale_OrderTransaction_Info.enumStatus.Sale Then
                         strInsertQuery.Append("(" & StringForExportDashBoardSummaryData_SummarySaleByHour_ForCenterDB( _
                                  CInt(tb.Rows(i).Item("ShopID")), _
                                  sql, _

@@ -18,7 +18,7 @@ Partial Public Class CalculateDataSQL
                                                                               ByRef endDate As Date)
         Dim dt As DataTable
         Dim strSQL As String
-        If dataType = 1 Then ' Export Sale Data
+        If dataType = POSCalculateDataForExport.EXPORTCENTERDB_DATATYPE_SALE Then
             ' For sale data the log keeps one row per exported SaleDate. The next start is the day
             ' after the latest one, so a day already logged is never exported again.
             strSQL = "Select Max(SaleDate) as SaleDate From Export_Sale_AutoExportToCenterDBLog Where ProductLevelID = " & shopID

@@ -26,9 +26,9 @@ Partial Public Class CalculateDataSQL
     End Try
   End Function
   Public Shared Function GetOrderDeteailForCalculateData(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal isFrontTable As Boolean, ByVal forCenterDB As Boolean) As DataTable
-    ' Builds the text "14, 16" for the NOT IN list. Order lines with these ProductSetType values
+    ' Builds the product set list for the NOT IN. Order lines with these ProductSetType values
     ' are left out of every variant below.
-    Dim strProductSetType As String = 14 & ", " & 16
+    Dim strProductSetType As String = Sale.Sale_OrderDetail_Info.enumProductSet.DefaultProduct & ", " & Sale.Sale_OrderDetail_Info.enumProductSet.CurrencyInput
     Dim strSql As String
     ' All four variants return the same column names, so callers can read rows by name whatever
     ' the source. Front tables take their prices from OrderDetailPriceCalculateTemp, renamed to

@@ -109,9 +109,9 @@ Partial Public Class CalculateDataSQL
             addString2 = " AND ot.ShopID = " & shopID & " "
         End If
 
-        Dim varTransStatusList As String = 2 & ", " & 5 & ", " & _
-                                           8 & ", " & 11 & ", " & _
-                                           12 & ", " & 13
+        Dim varTransStatusList As String = RecTransStatus.Save & ", " & RecTransStatus.Void & ", " & _
+                                           RecTransStatus.CloseCheckAndVoid & ", " & RecTransStatus.Other & ", " & _
+                                           RecTransStatus.VoidOther & ", " & 13
         Dim strSQL As String
         If Not forCenterDB Then
             strSQL = "Select ot.*, pl.ServiceChargeType, pl.ServiceCharge, pl.IsServiceChargeIncludeVAT, c.RegistrationNumber as ComputerRegisterNumber, " & _
@@ -145,9 +145,9 @@ Partial Public Class CalculateDataSQL
     End Function
 
     Public Shared Function GetAllTransactionForCalculateDataFromReportKey(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal reportKey As String, ByVal forCenterDB As Boolean) As DataTable
-        Dim varTransStatusList As String = 2 & ", " & 5 & ", " & _
-                                           8 & ", " & 11 & ", " & _
-                                           12 & ", " & 13
+        Dim varTransStatusList As String = RecTransStatus.Save & ", " & RecTransStatus.Void & ", " & _
+                                           RecTransStatus.CloseCheckAndVoid & ", " & RecTransStatus.Other & ", " & _
+                                           RecTransStatus.VoidOther & ", " & 13
 
         Dim strSQL As String
         If Not forCenterDB Then
@@ -234,7 +234,7 @@ Partial Public Class CalculateDataSQL
             whereString = " od.OrderDetailID = odd.OrderDetailID "
         End If
 
-        Dim itemStatusListForCalculate As String = 2 & ", " & 1 & ", " & 5 & ", " & 4
+        Dim itemStatusListForCalculate As String = OrderStatus.NonActiveNormal & ", " & OrderStatus.Normal & ", " & OrderStatus.NonActivePromotion & ", " & OrderStatus.Promotion
         Dim strSQL As String = "Select od.VATType, Sum(" & totalRetailPriceString & ") as TotalRetailPrice, Sum(" & salePriceString & ") as SalePrice " & _
                                "From " & orderDetailTableName & _
                                " Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND od.OrderStatusID IN (" & itemStatusListForCalculate & ") AND " & _

@@ -921,15 +921,15 @@ Module CalculateMemberRewardPointForExport
                 runningCount = 0
 
                 ' The transaction status is mapped to the void-reason text stored with the header.
-                ' Statuses not listed, and 2, store an empty string.
+                ' Statuses not listed, and Save, store an empty string.
                 Select Case transData.TransactionStatusID
-                    Case 2
+                    Case RecTransStatus.Save
                         voidReasonStr = ""
-                    Case 5, 8
+                    Case RecTransStatus.Void, RecTransStatus.CloseCheckAndVoid
                         voidReasonStr = "VOID"
-                    Case 12
+                    Case RecTransStatus.VoidOther
                         voidReasonStr = "VOID OTHER"
-                    Case 11
+                    Case RecTransStatus.Other
                         voidReasonStr = "OTHER"
                     Case Else
                         voidReasonStr = ""
