@@ -923,7 +923,6 @@ Module CalculateDashBoardDataForExport
         Dim currentTranTime As String
         Dim i As Integer
         Dim deletedCondition As Integer
-        Dim sql As String
         Dim nowProcessDetail As String
         Dim nowExportDate As String
 

@@ -75,7 +75,7 @@ Partial Public Class CalculateDataSQL
     Public Shared Function GetDashBoardSummarySaleByDate(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction,
                                                          ByVal groupOfShopID As String, ByVal startDate As String, ByVal endDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStr, transactionStatusSaleStr As String
+        Dim groupOfShopIDFilter, transactionStatusSaleStr As String
         Dim transactionStatusSaleList As String
 
         ' Only Sale, Void and Replace transactions are read. Any other status is dropped before
@@ -117,7 +117,7 @@ Partial Public Class CalculateDataSQL
     Public Shared Function GetDashBoardSummarySaleByMonth(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction,
                                                          ByVal groupOfShopID As String, ByVal startMonthDate As String, ByVal endMonthDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStr, transactionStatusSaleStr As String
+        Dim groupOfShopIDFilter, transactionStatusSaleStr As String
         Dim transactionStatusSaleList As String
 
         transactionStatusSaleList = Sale_OrderTransaction_Info.enumStatus.Sale & ", " & _
@@ -154,7 +154,7 @@ Partial Public Class CalculateDataSQL
     Public Shared Function GetDashBoardSummarySaleByHour(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objTrans As MySqlTransaction,
                                                          ByVal groupOfShopID As String, ByVal startDate As String, ByVal endDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStr, transactionStatusSaleStr As String
+        Dim groupOfShopIDFilter, transactionStatusSaleStr As String
         Dim transactionStatusSaleList As String
 
         transactionStatusSaleList = Sale_OrderTransaction_Info.enumStatus.Sale & ", " & _
@@ -204,7 +204,7 @@ Partial Public Class CalculateDataSQL
                                                             ByVal objTrans As MySqlTransaction, ByVal groupOfShopID As String,
                                                             ByVal startDate As String, ByVal endDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStr As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
 
         transactionStatusSale = Sale_OrderTransaction_Info.enumStatus.Sale
@@ -233,7 +233,7 @@ Partial Public Class CalculateDataSQL
                                                             ByVal startDate As String, ByVal endDate As String,
                                                             ByVal saleByProducType As Integer) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStr As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
         Dim orderStatusSale As String
         Dim filterStrSelect, filterStrGroup As String
@@ -279,7 +279,7 @@ Partial Public Class CalculateDataSQL
                                                             ByVal objTrans As MySqlTransaction, ByVal groupOfShopID As String,
                                                             ByVal startDate As String, ByVal endDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStrDefault As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
 
         transactionStatusSale = Sale_OrderTransaction_Info.enumStatus.Sale
@@ -307,7 +307,7 @@ Partial Public Class CalculateDataSQL
                                                                       ByVal objTrans As MySqlTransaction, ByVal groupOfShopID As String,
                                                                       ByVal startMonthDate As String, ByVal endMonthDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStrDefault As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
 
         transactionStatusSale = Sale_OrderTransaction_Info.enumStatus.Sale
@@ -334,7 +334,7 @@ Partial Public Class CalculateDataSQL
                                                            ByVal objTrans As MySqlTransaction, ByVal groupOfShopID As String,
                                                            ByVal startDate As String, ByVal endDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStrDefault As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
 
         transactionStatusSale = Sale_OrderTransaction_Info.enumStatus.Sale
@@ -361,7 +361,7 @@ Partial Public Class CalculateDataSQL
                                                                      ByVal objTrans As MySqlTransaction, ByVal groupOfShopID As String,
                                                                      ByVal startMonthDate As String, ByVal endMonthDate As String) As DataTable
         Dim sqlSelect As String
-        Dim groupOfShopIDFilter, filterStrDefault As String
+        Dim groupOfShopIDFilter As String
         Dim transactionStatusSale As Integer
 
         transactionStatusSale = Sale_OrderTransaction_Info.enumStatus.Sale
@@ -399,7 +399,7 @@ Partial Public Class CalculateDataSQL
                                                      ByVal startDate As String, ByVal endDate As String,
                                                      ByRef dtProductGroup As DataTable,
                                                      ByRef dtProductDept As DataTable) As DataTable
-        Dim sqlSelect, sqlStrDef1, sqlWhereCaluationProductMaster As String
+        Dim sqlSelect, sqlStrDef1 As String
 
         sqlStrDef1 = Sale_OrderDetail_Info.enumProductSet.DefaultProduct & ", " & _
                         Sale_OrderDetail_Info.enumProductSet.CurrencyInput

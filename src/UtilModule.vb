@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Xml.Serialization
 Module UtilModule
     Friend Function WriteDataLogFile(ByVal logFolder As String, ByVal logHeader As String, ByVal logDetail As String) As Boolean
-        Dim logFileName, logDateNowStr, logDirFullPath, logFullPathFileName As String
+        Dim logFileName, logDirFullPath, logFullPathFileName As String
         Dim fileStream As FileStream = Nothing
         Dim logStreamWriter As StreamWriter
         Dim defaultCultureInfo As System.Globalization.CultureInfo
