@@ -887,11 +887,9 @@ Module CalculateMemberRewardPointForExport
             Return True
         End If
 
-        Dim sqlStr As String
         Dim voidReasonStr As String
         Dim objTran As MySql.Data.MySqlClient.MySqlTransaction
 
-        sqlStr = ""
         voidReasonStr = ""
 
         objTran = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)

@@ -421,10 +421,8 @@ Public Class POSCalculateDataForExport
     End Function
 
     Public Shared Function CalculateDashBoardSummarySaleForAllDay_ForCenterDB(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objCenterCnn As MySqlConnection, ByVal startDate As Date, ByVal endDate As Date, ByVal shopID As Integer, ByVal writeLogFolder As String, ByRef resultText As String) As Boolean
-        Dim strStartDate, strEndDate, strInvID As String
+        Dim strInvID As String
 
-        strStartDate = POSUT.FormatDateForMySQL(startDate)
-        strEndDate = POSUT.FormatDateForMySQL(endDate)
         Dim logText As String
         logText = "Export Dash Board Summary Sale For CenterDB : ShopID = " & shopID & ", StartDate = " & Format(startDate, "dd/MM/yyyy") & " , EndDate = " & Format(endDate, "dd/MM/yyyy")
         UtilModule.WriteDataLogFile(writeLogFolder, logText, "")
@@ -438,18 +436,14 @@ Public Class POSCalculateDataForExport
     ''' for a shop id of 0 or less.
     ''' </summary>
     Public Shared Function CalculateDashBoardSummarySaleForAutoExport_ForCenterDB(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objCenterCnn As MySqlConnection, ByVal writeLogFolder As String, ByRef resultText As String) As Boolean
-        Dim strStartDate, strEndDate As String
         Dim startDate, endDate As Date
         CalculateDataSQL.GetStartAndEndExportDateFromAutoExportToCenterDB(dbUtil, objCnn, EXPORTCENTERDB_DATATYPE_DASHBOARD_SUMMARYSALE, 0, startDate, endDate)
-        If (startDate = Nothing) Then strStartDate = "" Else strStartDate = POSUT.FormatDateForMySQL(startDate)
-        If (endDate = Nothing) Then strEndDate = "" Else strEndDate = POSUT.FormatDateForMySQL(endDate)
         Dim logText As String
         logText = "Export Dash Board Summary Sale For AutoExport For CenterDB : StartDate = " & Format(startDate, "dd/MM/yyyy") & " , EndDate = " & Format(endDate, "dd/MM/yyyy")
         UtilModule.WriteDataLogFile(writeLogFolder, logText, "")
         Dim autoExportDateTime As String
         autoExportDateTime = POSUT.FormatDateTimeForMySQL(POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(dbUtil, objCnn))
-        ' Dates are passed as Date values; the formatted strings above are only used for nothing
-        ' but this method's flow, so the process receives the raw dates.
+        ' Dates are passed as Date values, so the process receives the raw dates.
         If Not CalculateDashBoardDataForExport.CalculateDashBoardSummaryDataForExport(dbUtil, objCnn, objCenterCnn, startDate, endDate, "", writeLogFolder, resultText) Then Return False
         logText = "Export Dash Board Summary Sale For AutoExport For CenterDB : InsertAutoExportLog"
         UtilModule.WriteDataLogFile(writeLogFolder, logText, " ")
