@@ -120,7 +120,7 @@ Module CalculateDashBoardDataForExport
             Dim mExport As Boolean
             Dim mExportVoid As Boolean
 
-            Dim xTmp As String
+            Dim batchText As String
             If tb.Rows.Count <> 0 Then
                 ' The loop runs one step past the last row, to i = Rows.Count. That extra step
                 ' only flushes what is still buffered and then leaves at Exit For, so no row is
@@ -152,13 +152,13 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         '.............
                         '     Insert Sale
                         '.............
-                        If xTmp <> "" Then
+                        If batchText <> "" Then
                             AddDataForExportDashBoardSummaryData_SummarySaleByDate_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                    , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                    , Mid(batchText, 1, Len(batchText) - 2))
                         End If
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
@@ -168,13 +168,13 @@ Module CalculateDashBoardDataForExport
                     ' The void buffer is flushed on its own count, independently of the sale
                     ' buffer above.
                     If mExportVoid Then
-                        xTmp = strInsertQueryForVoid.ToString()
+                        batchText = strInsertQueryForVoid.ToString()
                         '.............
                         '     Insert Void
                         '.............
-                        If xTmp <> "" Then
+                        If batchText <> "" Then
                             AddDataForExportDashBoardSummaryData_SummaryVoidSaleByDate_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                    , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                    , Mid(batchText, 1, Len(batchText) - 2))
                         End If
 
                         strInsertQueryForVoid = New StringBuilder
@@ -279,13 +279,13 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         '.............
                         '     Insert Sale
                         '.............
-                        If xTmp <> "" Then
+                        If batchText <> "" Then
                             AddDataForExportDashBoardSummaryData_SummarySaleByMonth_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                    , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                    , Mid(batchText, 1, Len(batchText) - 2))
                         End If
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
@@ -293,13 +293,13 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExportVoid Then
-                        xTmp = strInsertQueryForVoid.ToString()
+                        batchText = strInsertQueryForVoid.ToString()
                         '.............
                         '     Insert Void
                         '.............
-                        If xTmp <> "" Then
+                        If batchText <> "" Then
                             AddDataForExportDashBoardSummaryData_SummaryVoidSaleByMonth_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                    , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                    , Mid(batchText, 1, Len(batchText) - 2))
                         End If
 
                         strInsertQueryForVoid = New StringBuilder
@@ -381,10 +381,10 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
-                        If xTmp <> "" Then
+                        batchText = strInsertQuery.ToString()
+                        If batchText <> "" Then
                             AddDataForExportDashBoardSummaryData_SummarySaleByHour_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                    , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                    , Mid(batchText, 1, Len(batchText) - 2))
                         End If
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
@@ -455,9 +455,9 @@ Module CalculateDashBoardDataForExport
                     ' right after each size flush, so the buffer holds at least one row whenever
                     ' mExport is set.
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SaleByPayment_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -510,9 +510,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SummaryPromotionByDate_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -567,9 +567,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SummaryPromotionByMonth_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -621,9 +621,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SummaryVoucherByDate_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -678,9 +678,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SummaryVoucherByMonth_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -731,9 +731,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SaleByProduct_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -785,9 +785,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SaleByProductDept_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -839,9 +839,9 @@ Module CalculateDashBoardDataForExport
                     End If
 
                     If mExport Then
-                        xTmp = strInsertQuery.ToString()
+                        batchText = strInsertQuery.ToString()
                         AddDataForExportDashBoardSummaryData_SaleByProductGroup_ForCenterDB(dbUtil, objCenterCnn, objTran _
-                                                , Mid(xTmp, 1, Len(xTmp) - 2))
+                                                , Mid(batchText, 1, Len(batchText) - 2))
                         strInsertQuery = New StringBuilder
                         mNumIns = 0
                     End If
@@ -986,7 +986,7 @@ Module CalculateDashBoardDataForExport
         Try
             nowProcessDetail = "Delete Product Data Into DB"
             Dim q As Integer = 0
-            Dim strW As String
+            Dim batchText As String
             Dim mExport As Boolean
             Dim strInsertQuery As StringBuilder = New StringBuilder
             ' For each master table, existing center rows are first deleted by ID in lists of at
@@ -1008,12 +1008,12 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString()
-                    If strW <> "" Then
-                        ' Strips the trailing ", " so strW is a plain comma-separated list of IDs.
-                        strW = Mid(strW, 1, Len(strW) - 2)
+                    batchText = strInsertQuery.ToString()
+                    If batchText <> "" Then
+                        ' Strips the trailing ", " so batchText is a comma-separated list of IDs.
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
 
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductItem", "ProductItemID", strW)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductItem", "ProductItemID", batchText)
 
                     End If
                     strInsertQuery = New StringBuilder
@@ -1033,7 +1033,7 @@ Module CalculateDashBoardDataForExport
             strInsertQuery = New StringBuilder
             q = 0
             ' With no rows the loop leaves at i = 0 without flushing. Otherwise a row is appended
-            ' after every flush, so strW is never empty when Mid trims it.
+            ' after every flush, so batchText is never empty when Mid trims it.
             For i = 0 To tbProduct.Rows.Count()
                 If i = 0 Then
                     mExport = False
@@ -1046,9 +1046,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString()
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_Product_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString()
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_Product_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1092,10 +1092,10 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString()
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductDept", "ProductDeptID", strW)
+                    batchText = strInsertQuery.ToString()
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductDept", "ProductDeptID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1124,9 +1124,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString()
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_ProductDept_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString()
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_ProductDept_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1166,11 +1166,11 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString()
+                    batchText = strInsertQuery.ToString()
 
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductGroup", "ProductGroupID", strW)
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ProductGroup", "ProductGroupID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1199,9 +1199,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_ProductGroup_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_ProductGroup_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1240,10 +1240,10 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_PayTypeInfo", "PayTypeID", strW)
+                    batchText = strInsertQuery.ToString
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_PayTypeInfo", "PayTypeID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1272,9 +1272,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_PayTypeInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_PayTypeInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1314,10 +1314,10 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_PromotionInfo", "PromotionID", strW)
+                    batchText = strInsertQuery.ToString
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_PromotionInfo", "PromotionID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1354,9 +1354,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_Promotion_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_Promotion_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1413,10 +1413,10 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_VoucherInfo", "VoucherTypeID", strW)
+                    batchText = strInsertQuery.ToString
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_VoucherInfo", "VoucherTypeID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1450,9 +1450,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_VoucherInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_VoucherInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If
@@ -1499,10 +1499,10 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    If strW <> "" Then
-                        strW = Mid(strW, 1, Len(strW) - 2)
-                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ShopInfo", "ShopID", strW)
+                    batchText = strInsertQuery.ToString
+                    If batchText <> "" Then
+                        batchText = Mid(batchText, 1, Len(batchText) - 2)
+                        DeleteDashBoardMasterData(dbUtil, objCenterCnn, objTran, "DB_ShopInfo", "ShopID", batchText)
                     End If
                     strInsertQuery = New StringBuilder
                     q = 0
@@ -1537,9 +1537,9 @@ Module CalculateDashBoardDataForExport
                 End If
 
                 If mExport Then
-                    strW = strInsertQuery.ToString
-                    strW = Mid(strW, 1, Len(strW) - 2)
-                    AddDataForExportDashBoardMasterData_ShopInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, strW)
+                    batchText = strInsertQuery.ToString
+                    batchText = Mid(batchText, 1, Len(batchText) - 2)
+                    AddDataForExportDashBoardMasterData_ShopInfo_ForCenterDB(dbUtil, objCenterCnn, objTran, batchText)
                     strInsertQuery = New StringBuilder
                     q = 0
                 End If

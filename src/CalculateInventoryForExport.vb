@@ -74,7 +74,7 @@ Module CalculateInventoryForExport
     ''' </summary>
     Private Function CalculateInventoryDataForExport(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal objCenterCnn As MySqlConnection, ByVal rDocData As DataRow, _
                                                      ByVal forCenterDB As Boolean, ByVal writeLogFolder As String, ByRef resultText As String) As Boolean
-        Dim trnCenterCenter As MySqlTransaction
+        Dim objTran As MySqlTransaction
         Dim docDetailData As Export_CalDocDetail_Data
         Dim findDocData As Export_CalDocument_Data
         Dim tableInfo As DataTable
@@ -170,7 +170,7 @@ Module CalculateInventoryForExport
             End If
 
             ''Add Document Data Into DB
-            trnCenterCenter = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
+            objTran = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
             ' The deletes and inserts below share the Serializable transaction begun just above.
             ' Any failure rolls back the deletes too, so the earlier center copy of the document
             ' stays in place.
@@ -179,11 +179,11 @@ Module CalculateInventoryForExport
                 ' Deleting the document and its details first is what lets a rerun replace earlier
                 ' copies instead of duplicating them.
                 processText = "Delete Current Document Data Into DB"
-                CalculateDataSQL.DeleteExportInventory_Document(dbUtil, objCenterCnn, trnCenterCenter, _
+                CalculateDataSQL.DeleteExportInventory_Document(dbUtil, objCenterCnn, objTran, _
                                                                 findDocData.DocumentID, findDocData.ShopID)
 
                 processText = "Delete Current DocumentDetail Into DB"
-                CalculateDataSQL.DeleteExportInventory_DocumentDetail(dbUtil, objCenterCnn, trnCenterCenter, _
+                CalculateDataSQL.DeleteExportInventory_DocumentDetail(dbUtil, objCenterCnn, objTran, _
                                                                       findDocData.DocumentID, findDocData.ShopID)
 
                 processText = "Add Document Data Into DB"
@@ -224,7 +224,7 @@ Module CalculateInventoryForExport
                         ' Drops the trailing ", " that every appended row ends with, leaving a
                         ' comma-separated list of value groups for one insert.
                         strInsertDocDetailProcess = Mid(strInsertDocDetailProcess, 1, Len(strInsertDocDetailProcess) - 2)
-                        CalculateDataSQL.AddDataForExportInventory_DocumentDetail_CenterDB(dbUtil, objCenterCnn, trnCenterCenter, _
+                        CalculateDataSQL.AddDataForExportInventory_DocumentDetail_CenterDB(dbUtil, objCenterCnn, objTran, _
                                                                                            tableInfo, strInsertDocDetailProcess)
                         strInsertDocDetail = New System.Text.StringBuilder
                         countDocDetail = 0
@@ -274,15 +274,15 @@ Module CalculateInventoryForExport
                                                                                                               findDocData.DocumentNetPriceBeforeVAT, findDocData.DocumentNetPriceVAT, _
                                                                                                               inputDate, approveDate, cancelDate, exportProcessDateTime) & ") "
 
-                CalculateDataSQL.AddDataForExportInventory_Document_CenterDB(dbUtil, objCenterCnn, trnCenterCenter, _
+                CalculateDataSQL.AddDataForExportInventory_Document_CenterDB(dbUtil, objCenterCnn, objTran, _
                                                                              strInsertDocDetailProcess)
 
-                trnCenterCenter.Commit()
+                objTran.Commit()
                 processText = "Success"
             Catch ex As Exception
                 ' The error is recorded through objCnn and in the log file. The center only
                 ' receives the failure log written by the caller.
-                trnCenterCenter.Rollback()
+                objTran.Rollback()
                 resultText = processText & " : " & ex.ToString
                 InsertErrorDetail(dbUtil, objCnn, "Calculate Data For Export To CenterDB Failed : " & resultText)
 

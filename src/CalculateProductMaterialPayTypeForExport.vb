@@ -30,12 +30,12 @@ Module CalculateProductMaterialPayTypeForExport
         Dim dtSaleMode As DataTable
         Dim i As Integer
         Dim j As Integer
-        Dim tQ As MySqlTransaction
+        Dim objTran As MySqlTransaction
         Dim rdExportProduct As Export_Product_Data
         Dim rdExportProductPrice As Export_ProductPrice_Data
         Dim lstExportProduct As List(Of Export_Product_Data)
         Dim lstExportProductPrice As List(Of Export_ProductPrice_Data)
-        Dim cmbEx As StringBuilder
+        Dim batchBuilder As StringBuilder
         Dim isExecute As Boolean
         Dim updateDateStr As String
 
@@ -103,12 +103,12 @@ Module CalculateProductMaterialPayTypeForExport
             ' Every delete and insert below runs in this one Serializable transaction. The center
             ' tables either receive the whole new set or, on any exception, keep what they had.
             ' strText is reassigned before each step so the catch can name the step that failed.
-            tQ = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
+            objTran = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
             Try
                 strText = "Delete Product/ ProductPrice Data Into DB"
 
                 j = 0
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 ' Runs one step past the last index so the final partial batch is flushed at i =
                 ' Count. A batch is sent once j exceeds 3000, before item i is added, so each
                 ' statement carries 3001 IDs: 7000 products give deletes of 3001, 3001 and 998
@@ -126,14 +126,14 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strSql = cmbEx.ToString
+                        strSql = batchBuilder.ToString
                         If strSql <> "" Then
                             ' Drops the trailing ", " left by the last Append.
                             strSql = Mid(strSql, 1, Len(strSql) - 2)
-                            DeleteExportProductMaster(dbUtil, objCenterCnn, tQ, strSql)
+                            DeleteExportProductMaster(dbUtil, objCenterCnn, objTran, strSql)
                         End If
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportProduct.Count Then
@@ -143,12 +143,12 @@ Module CalculateProductMaterialPayTypeForExport
 
                     ' Only the products in this export are deleted on the center side, by ID. The
                     ' material and payment exports below call their delete without any IDs.
-                    cmbEx.Append(rdExportProduct.ProductID & ", ")
+                    batchBuilder.Append(rdExportProduct.ProductID & ", ")
                     j += 1
                 Next
 
                 strText = "Add Product Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 ' Same batching as the delete loop, but it flushes at 1001 rows: 2500 products go
                 ' as 1001, 1001 and 498. The i = 0 branch keeps Mid below from ever seeing an
@@ -165,11 +165,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportProduct_Product_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportProduct_Product_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportProduct.Count Then
@@ -184,12 +184,12 @@ Module CalculateProductMaterialPayTypeForExport
                     Else
                         updateDateStr = FormatDateTimeForMySQL(rdExportProduct.UpdateDate)
                     End If
-                    cmbEx.Append("(" & StringForExportProduct_Product_ForCenterDB(rdExportProduct.ProductID, rdExportProduct.ProductCode, rdExportProduct.ProductName, rdExportProduct.ProductDeptID, rdExportProduct.ProductDeptCode, rdExportProduct.ProductDeptName, rdExportProduct.ProductGroupID, rdExportProduct.ProductGroupCode, rdExportProduct.ProductGroupName, rdExportProduct.ProductSetType, rdExportProduct.VATType, rdExportProduct.HasServiceCharge, rdExportProduct.Activated, rdExportProduct.Deleted, updateDateStr, strInsertDate) & "), ")
+                    batchBuilder.Append("(" & StringForExportProduct_Product_ForCenterDB(rdExportProduct.ProductID, rdExportProduct.ProductCode, rdExportProduct.ProductName, rdExportProduct.ProductDeptID, rdExportProduct.ProductDeptCode, rdExportProduct.ProductDeptName, rdExportProduct.ProductGroupID, rdExportProduct.ProductGroupCode, rdExportProduct.ProductGroupName, rdExportProduct.ProductSetType, rdExportProduct.VATType, rdExportProduct.HasServiceCharge, rdExportProduct.Activated, rdExportProduct.Deleted, updateDateStr, strInsertDate) & "), ")
                     j += 1
                 Next
 
                 strText = "Add ProductPrice Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 For i = 0 To lstExportProductPrice.Count
                     If i = 0 Then
@@ -203,11 +203,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportProduct_ProductPrice_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportProduct_ProductPrice_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportProductPrice.Count Then
@@ -216,16 +216,16 @@ Module CalculateProductMaterialPayTypeForExport
                     rdExportProductPrice = lstExportProductPrice.Item(i)
 
                     ' Price validity dates are formatted date-only, without a time part.
-                    cmbEx.Append("(" & StringForExportProduct_ProductPrice_ForCenterDB(rdExportProductPrice.ProductPriceID, rdExportProductPrice.ProductID, rdExportProductPrice.ProductPrice, rdExportProductPrice.SaleMode, FormatDateForMySQL(rdExportProductPrice.FromDate), FormatDateForMySQL(rdExportProductPrice.ToDate)) & "), ")
+                    batchBuilder.Append("(" & StringForExportProduct_ProductPrice_ForCenterDB(rdExportProductPrice.ProductPriceID, rdExportProductPrice.ProductID, rdExportProductPrice.ProductPrice, rdExportProductPrice.SaleMode, FormatDateForMySQL(rdExportProductPrice.FromDate), FormatDateForMySQL(rdExportProductPrice.ToDate)) & "), ")
                     j += 1
                 Next
 
                 ' Sale modes are deleted and reloaded in full inside the same transaction, after
                 ' the product prices are inserted.
-                DeleteMasterSaleMode(dbUtil, objCenterCnn, tQ)
+                DeleteMasterSaleMode(dbUtil, objCenterCnn, objTran)
 
                 strText = "Add Salemode Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 For i = 0 To dtSaleMode.Rows.Count
                     If i = 0 Then
@@ -239,11 +239,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportProduct_SaleMode_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportProduct_SaleMode_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = dtSaleMode.Rows.Count Then
@@ -255,19 +255,19 @@ Module CalculateProductMaterialPayTypeForExport
                     If IsDBNull(dtSaleMode.Rows(i)("SaleModeName")) = True Then
                         dtSaleMode.Rows(i)("SaleModeName") = ""
                     End If
-                    cmbEx.Append("(" & StringForExportProduct_SaleMode_ForCenterDB(CInt(dtSaleMode.Rows(i)("SaleModeID")), CStr(dtSaleMode.Rows(i)("SaleModeName"))) & "), ")
+                    batchBuilder.Append("(" & StringForExportProduct_SaleMode_ForCenterDB(CInt(dtSaleMode.Rows(i)("SaleModeID")), CStr(dtSaleMode.Rows(i)("SaleModeName"))) & "), ")
                     j += 1
                 Next
 
 
-                tQ.Commit()
+                objTran.Commit()
                 strText = "Success"
 
             Catch ex As Exception
                 ' The rollback comes first. The error detail then goes to the shop database and
-                ' the failure row to the center log, and that insert is not given tQ, so the
+                ' the failure row to the center log, and that insert is not given objTran, so the
                 ' record is not undone with the data.
-                tQ.Rollback()
+                objTran.Rollback()
                 resultText = strText & " : " & ex.ToString
                 InsertErrorDetail(dbUtil, objCnn, "Calculate Data For Product Master Data To CenterDB Failed : " & resultText)
                 WriteDataLogFile(writeLogFolder, resultText, "")
@@ -303,12 +303,12 @@ Module CalculateProductMaterialPayTypeForExport
         Dim dtUnit As DataTable
         Dim i As Integer
         Dim j As Integer
-        Dim tQ As MySqlTransaction
+        Dim objTran As MySqlTransaction
         Dim rdExportMaterial As Export_Material_Data
         Dim rdExportMaterialUnit As Export_MaterialUnit_Data
         Dim lstExportMaterial As List(Of Export_Material_Data)
         Dim lstExportMaterialUnit As List(Of Export_MaterialUnit_Data)
-        Dim cmbEx As StringBuilder
+        Dim batchBuilder As StringBuilder
         Dim isExecute As Boolean
         Dim updateDateStr As String
 
@@ -359,15 +359,15 @@ Module CalculateProductMaterialPayTypeForExport
             If forCenterDB = True Then
                 WriteDataLogFile(writeLogFolder, strText, "")
             End If
-            tQ = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
+            objTran = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
             Try
                 strText = "Delete Material Data Data Into DB"
                 ' This delete receives no IDs, unlike the product delete, and runs before any
                 ' material row is inserted.
-                DeleteExportMaterialMaster(dbUtil, objCenterCnn, tQ)
+                DeleteExportMaterialMaster(dbUtil, objCenterCnn, objTran)
 
                 strText = "Add Material Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 For i = 0 To lstExportMaterial.Count
                     If i = 0 Then
@@ -381,11 +381,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportMaterial_Material_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportMaterial_Material_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportMaterial.Count Then
@@ -399,17 +399,17 @@ Module CalculateProductMaterialPayTypeForExport
                     Else
                         updateDateStr = FormatDateTimeForMySQL(rdExportMaterial.UpdateDate)
                     End If
-                    cmbEx.Append("(" & StringForExportMaterial_Material_ForCenterDB(rdExportMaterial.MaterialID, rdExportMaterial.MaterialCode, rdExportMaterial.MaterialName, rdExportMaterial.MaterialDeptID, rdExportMaterial.MaterialDeptCode, rdExportMaterial.MaterialDeptName, rdExportMaterial.MaterialGroupID, rdExportMaterial.MaterialGroupCode, rdExportMaterial.MaterialGroupName, rdExportMaterial.TaxType, rdExportMaterial.UnitSmallID, rdExportMaterial.Deleted, updateDateStr, strInsertDate) & "), ")
+                    batchBuilder.Append("(" & StringForExportMaterial_Material_ForCenterDB(rdExportMaterial.MaterialID, rdExportMaterial.MaterialCode, rdExportMaterial.MaterialName, rdExportMaterial.MaterialDeptID, rdExportMaterial.MaterialDeptCode, rdExportMaterial.MaterialDeptName, rdExportMaterial.MaterialGroupID, rdExportMaterial.MaterialGroupCode, rdExportMaterial.MaterialGroupName, rdExportMaterial.TaxType, rdExportMaterial.UnitSmallID, rdExportMaterial.Deleted, updateDateStr, strInsertDate) & "), ")
                     j += 1
                 Next
 
                 ' Units are deleted only after every material batch has been inserted, still
                 ' inside the same transaction.
                 strText = "Delete MaterialUnit Data Into DB"
-                DeleteExportMaterialUnit(dbUtil, objCenterCnn, tQ)
+                DeleteExportMaterialUnit(dbUtil, objCenterCnn, objTran)
 
                 strText = "Add MaterialUnit Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 For i = 0 To lstExportMaterialUnit.Count
                     If i = 0 Then
@@ -423,11 +423,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportMaterial_Unit_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportMaterial_Unit_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportMaterialUnit.Count Then
@@ -435,15 +435,15 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
                     rdExportMaterialUnit = lstExportMaterialUnit.Item(i)
 
-                    cmbEx.Append("(" & StringForExportMaterial_Unit_ForCenterDB(rdExportMaterialUnit.UnitSmallID, rdExportMaterialUnit.UnitID, rdExportMaterialUnit.UnitSmallName, rdExportMaterialUnit.UnitLargeName, rdExportMaterialUnit.UnitSmallRatio, rdExportMaterialUnit.UnitLargeRatio) & "), ")
+                    batchBuilder.Append("(" & StringForExportMaterial_Unit_ForCenterDB(rdExportMaterialUnit.UnitSmallID, rdExportMaterialUnit.UnitID, rdExportMaterialUnit.UnitSmallName, rdExportMaterialUnit.UnitLargeName, rdExportMaterialUnit.UnitSmallRatio, rdExportMaterialUnit.UnitLargeRatio) & "), ")
                     j += 1
                 Next
 
-                tQ.Commit()
+                objTran.Commit()
                 strText = "Success"
 
             Catch ex As Exception
-                tQ.Rollback()
+                objTran.Rollback()
                 resultText = strText & " : " & ex.ToString
                 InsertErrorDetail(dbUtil, objCnn, "Calculate Data For Material/ Unit Data To CenterDB Failed : " & resultText)
                 WriteDataLogFile(writeLogFolder, resultText, "")
@@ -664,10 +664,10 @@ Module CalculateProductMaterialPayTypeForExport
         Dim dtPayType As DataTable
         Dim i As Integer
         Dim j As Integer
-        Dim tQ As MySqlTransaction
+        Dim objTran As MySqlTransaction
         Dim rdExportPaymentType As Export_PaymentType_Data
         Dim lstExportPaymentType As List(Of Export_PaymentType_Data)
-        Dim cmbEx As StringBuilder
+        Dim batchBuilder As StringBuilder
         Dim isExecute As Boolean
 
         If forCenterDB = True Then
@@ -701,13 +701,13 @@ Module CalculateProductMaterialPayTypeForExport
             If forCenterDB = True Then
                 WriteDataLogFile(writeLogFolder, strText, "")
             End If
-            tQ = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
+            objTran = objCenterCnn.BeginTransaction(IsolationLevel.Serializable)
             Try
                 strText = "Delete Payment Data Data Into DB"
-                DeleteExportPaymentMaster(dbUtil, objCenterCnn, tQ)
+                DeleteExportPaymentMaster(dbUtil, objCenterCnn, objTran)
 
                 strText = "Add Payment Data Into DB"
-                cmbEx = New StringBuilder
+                batchBuilder = New StringBuilder
                 j = 0
                 For i = 0 To lstExportPaymentType.Count
                     If i = 0 Then
@@ -721,11 +721,11 @@ Module CalculateProductMaterialPayTypeForExport
                     End If
 
                     If isExecute = True Then
-                        strValueText = cmbEx.ToString
+                        strValueText = batchBuilder.ToString
                         strValueText = Mid(strValueText, 1, Len(strValueText) - 2)
-                        AddDataForExportPaymentMaster_ForCenterDB(dbUtil, objCenterCnn, tQ, strValueText)
+                        AddDataForExportPaymentMaster_ForCenterDB(dbUtil, objCenterCnn, objTran, strValueText)
 
-                        cmbEx = New StringBuilder
+                        batchBuilder = New StringBuilder
                         j = 0
                     End If
                     If i = lstExportPaymentType.Count Then
@@ -735,15 +735,15 @@ Module CalculateProductMaterialPayTypeForExport
 
                     ' The argument order follows StringForExportPaymentMaster, with IsAvailable
                     ' ahead of IsSale, not the order the fields were filled.
-                    cmbEx.Append("(" & StringForExportPaymentMaster_ForCenterDB(rdExportPaymentType.PayTypeID, rdExportPaymentType.PayTypeName, rdExportPaymentType.IsAvailable, rdExportPaymentType.IsSale, rdExportPaymentType.IsVAT, rdExportPaymentType.IsStockOnly, strInsertDate) & "), ")
+                    batchBuilder.Append("(" & StringForExportPaymentMaster_ForCenterDB(rdExportPaymentType.PayTypeID, rdExportPaymentType.PayTypeName, rdExportPaymentType.IsAvailable, rdExportPaymentType.IsSale, rdExportPaymentType.IsVAT, rdExportPaymentType.IsStockOnly, strInsertDate) & "), ")
                     j += 1
                 Next
 
-                tQ.Commit()
+                objTran.Commit()
                 strText = "Success"
 
             Catch ex As Exception
-                tQ.Rollback()
+                objTran.Rollback()
                 resultText = strText & " : " & ex.ToString
                 InsertErrorDetail(dbUtil, objCnn, "Calculate Data For Payment Data To CenterDB Failed : " & resultText)
                 WriteDataLogFile(writeLogFolder, resultText, "")

@@ -808,7 +808,7 @@ Module CalculateSaleForExport
     ''' figures for retail, other income, service charge, receipt total and discount. The object
     ''' passed in is replaced. Any exception returns False with its text in resultText.
     ''' </summary>
-    Private Function SetTransactionDataForExport(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal rTransData As DataRow, ByVal dtSDCDiscountOrder As DataTable, ByVal priceIncludeServiceChargeType As Integer, ByVal serviceChargePercentForPriceIncludeServiceCharge As Decimal, ByVal noDecimalDigit As Decimal, ByVal isFrontTable As Boolean, ByVal forCenterDB As Boolean, ByRef transData As Export_CalOrderTransaction_Data, ByRef resultText As String) As Boolean
+    Private Function SetTransactionDataForExport(ByVal dbUtil As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal rTransData As DataRow, ByVal dtSCDDiscountOrderDetail As DataTable, ByVal priceIncludeServiceChargeType As Integer, ByVal serviceChargePercentForPriceIncludeServiceCharge As Decimal, ByVal noDecimalDigit As Decimal, ByVal isFrontTable As Boolean, ByVal forCenterDB As Boolean, ByRef transData As Export_CalOrderTransaction_Data, ByRef resultText As String) As Boolean
         transData = New Export_CalOrderTransaction_Data
         Try
             Dim calOrderTransDiscountStep As Decimal
@@ -862,9 +862,9 @@ Module CalculateSaleForExport
             ' leaves 9.64.
             If Not transData.TransactionExemptVAT = 0 Then
                 Dim tmpTransactionVATFromOrderDiscount As Decimal = 0
-                For i As Integer = 0 To dtSDCDiscountOrder.Rows.Count - 1
-                    If dtSDCDiscountOrder.Rows(i).Item("VATType") = 1 Then
-                        tmpTransactionVATFromOrderDiscount = tmpTransactionVATFromOrderDiscount + dtSDCDiscountOrder.Rows(i).Item("DiscountPriceVAT")
+                For i As Integer = 0 To dtSCDDiscountOrderDetail.Rows.Count - 1
+                    If dtSCDDiscountOrderDetail.Rows(i).Item("VATType") = 1 Then
+                        tmpTransactionVATFromOrderDiscount = tmpTransactionVATFromOrderDiscount + dtSCDDiscountOrderDetail.Rows(i).Item("DiscountPriceVAT")
                     End If
                 Next
                 transData.TransactionExemptVAT -= tmpTransactionVATFromOrderDiscount

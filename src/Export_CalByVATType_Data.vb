@@ -13,19 +13,19 @@ Friend Class Export_CalByVATType_Data
 
     Public Shared Function NewCalByVATType(ByVal VATType As Integer, _
                                            ByVal Price As Decimal) As Export_CalByVATType_Data
-        Dim newCalices As New Export_CalByVATType_Data
-        newCalices.VATType = VATType
-        newCalices.OriginalPrice = Price
-        newCalices.PriceBeforeVAT = 0
-        newCalices.PriceVAT = 0
+        Dim newCalByVAT As New Export_CalByVATType_Data
+        newCalByVAT.VATType = VATType
+        newCalByVAT.OriginalPrice = Price
+        newCalByVAT.PriceBeforeVAT = 0
+        newCalByVAT.PriceVAT = 0
         ' A zero price is not counted, so an entry can exist with TotalRecord 0.
         If Price = 0 Then
-            newCalices.TotalRecord = 0
+            newCalByVAT.TotalRecord = 0
         Else
-            newCalices.TotalRecord = 1
+            newCalByVAT.TotalRecord = 1
         End If
-        newCalices.CalculateRecord = 0
-        Return newCalices
+        newCalByVAT.CalculateRecord = 0
+        Return newCalByVAT
     End Function
 
     ''' <summary>
